@@ -1,0 +1,106 @@
+Imports System
+Imports Microsoft.Win32.Registry
+Imports Microsoft.Win32.RegistryKey
+Imports System.IO
+Public Class QBReboot
+#Region "Structs"
+    ''' <summary>
+    ''' One entry per version subkey: Path holds the folder of the registry "Path" value,
+    ''' ProductName the "Product" value, ProductVersion the subkey name read as a number.
+    ''' </summary>
+    Public Structure QBInstallationInfo
+        Dim Path As String
+        Dim ProductName As String
+        Dim ProductVersion As Single
+    End Structure
+#End Region
+#Region "Function Calls"
+    Public Shared Function QBGetCurrentInstallations() As ArrayList
+        Dim al As New ArrayList
+        Dim rk As Microsoft.Win32.RegistryKey
+        ' Each subkey under this key is taken as one installed version.
+        rk = LocalMachine.OpenSubKey("Software\Intuit\QuickBooks")
+        ' With no key or no subkeys, the user is told and an empty list comes back.
+        If rk Is Nothing OrElse rk.GetSubKeyNames.Length = 0 Then
+            MsgBox("Cannot find a QuickBooks installation on your computer")
+            Return al
+        End If
+        Dim s() As String
+        Dim strKey As String
+        Dim element As QBInstallationInfo
+        s = rk.GetSubKeyNames
+        For Each strKey In s
+            Dim temp() As String
+            temp = GetKeyWithInfo(rk.OpenSubKey(strKey))
+
+            If temp(0) <> "" Or temp(1) <> "" Then
+                element = New QBInstallationInfo
+                ' Cuts the stored path after its last backslash, so "C:\App\bin\app.exe" becomes
+                ' "C:\App\bin\".
+                element.Path = temp(0).Substring(0, temp(0).LastIndexOf("\") + 1)
+                element.ProductName = temp(1)
+                ' The subkey name is the version, so "19.0" gives 19.0; a non-numeric name makes
+                ' this conversion throw.
+                element.ProductVersion = CType(strKey, Single)
+                al.Add(element)
+            End If
+        Next
+        Return al
+    End Function
+    Private Shared Function GetInstallationInfo(ByVal Key As Microsoft.Win32.RegistryKey) As String()
+        ' Three slots; only 0 (Path) and 1 (Product) are filled, and a missing value leaves its
+        ' slot Nothing.
+        Dim temp(2) As String
+        If Key.GetValueNames.Length > 0 Then
+            Dim Value As String
+            Dim str() As String = Key.GetValueNames
+            For Each Value In str
+                If Value = "Path" Then
+                    temp(0) = Key.GetValue(Value)
+                End If
+                If Value = "Product" Then
+                    temp(1) = Key.GetValue(Value)
+                End If
+            Next
+        End If
+        Return temp
+    End Function
+    Private Shared Function GetKeyWithInfo(ByVal Key As Microsoft.Win32.RegistryKey) As String()
+        Dim temp() As String = GetInstallationInfo(Key)
+        Dim buffer(2) As String
+        If temp(0) <> "" Or temp(0) <> "" Then Return temp
+        'If we get to this point we need to iterate through the subkeys.
+        If Key.GetSubKeyNames.Length > 0 Then
+            Dim str() As String = Key.GetSubKeyNames
+            For Each strKey As String In str
+                ' Returns inside the loop, so only the first subkey at each level is searched.
+                Return GetKeyWithInfo(Key.OpenSubKey(strKey))
+            Next
+        Else
+            Return buffer
+        End If
+        Return Nothing
+    End Function
+    Public Shared Sub RunFix()
+        Dim maxVersion As Integer
+        Dim toFix As QBInstallationInfo
+        For Each element As QBInstallationInfo In QBGetCurrentInstallations()
+            ' The maximum is kept as an Integer, so versions 18.0 then 19.0 leave toFix at 19.0.
+            If maxVersion < element.ProductVersion Then
+                maxVersion = CInt(element.ProductVersion)
+                toFix = element
+            End If
+        Next
+        ' With no installations, toFix keeps an empty Path and the check uses the bare script
+        ' name.
+        If File.Exists(toFix.Path & "reboot.bat") = True Then
+            Dim p As System.Diagnostics.Process
+            p = New System.Diagnostics.Process
+            p.StartInfo.FileName = toFix.Path & "reboot.bat"
+            p.Start()
+            ' Blocks the caller until the script exits.
+            p.WaitForExit()
+        End If
+    End Sub
+#End Region
+End Class
