@@ -15,6 +15,13 @@ namespace nslock17vb6 {
   [ComImport]
   public class ActiveLockClass : _ActiveLock, ActiveLock, __ActiveLock_Event {
     [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
+    public extern virtual void _VtblGap7_482();
+
+    public virtual extern event __ActiveLock_InvalidDateEventHandler InvalidDate;
+    public virtual extern event __ActiveLock_TransferenceEventHandler Transference;
+    public virtual extern event __ActiveLock_RegistrationEventHandler Registration;
+
+    [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
     [DispId(1610809361)]
     public extern virtual void Reset();
 

@@ -4,7 +4,6 @@
 using System.Runtime.InteropServices;
 
 namespace nslock17vb6 {
-  [TypeLibType(TypeLibTypeFlags.FHidden)]
   [ComVisible(false)]
   public delegate void __ActiveLock_InvalidDateEventHandler();
 }

@@ -5,6 +5,5 @@ using System.Runtime.InteropServices;
 
 namespace nslock17vb6 {
   [ComVisible(false)]
-  [TypeLibType(TypeLibTypeFlags.FHidden)]
   public delegate void __ActiveLock_TransferenceEventHandler([In, Out] ref bool WasSuccessful, [MarshalAs(UnmanagedType.BStr), In, Out] ref string LiberationKey);
 }
