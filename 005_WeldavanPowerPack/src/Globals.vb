@@ -112,11 +112,11 @@ Module Globals
             Throw ex
 		Finally
 			' Runs on success and failure alike, so no QuickBooks session is left open by this
-			' method.
+			' method, and a failed refresh leaves the flag clear and the splash hidden.
 			QBUtil.EndSessionCloseConnection()
+			Refreshing = False
+			Splash.SplashHide()
 		End Try
-		Refreshing = False
-        Splash.SplashHide()
     End Sub
 
 #End Region

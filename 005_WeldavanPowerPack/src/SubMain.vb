@@ -111,7 +111,7 @@ Module SubMain
         Catch ex As Exception
             MsgBox(HandleError(ex))
         Finally
-            ' RefreshLists leaves Refreshing set when it throws, so it is cleared here.
+            ' Refreshing is set above before the session opens, so a failure there is cleared here.
             Refreshing = False
         End Try
         frm1.Show()

@@ -182,13 +182,13 @@ Public Class frmProductList
 
 
             If frmImport.radioMax.Checked = True Then
-                importoption = CustomerProducts.DuplicateImportOptions.UseLastestPriceForHighestPriceForDuplicateItems
+                importoption = CustomerProducts.DuplicateImportOptions.Maximum
             End If
             If frmImport.radioMin.Checked = True Then
-                importoption = CustomerProducts.DuplicateImportOptions.UseLastestPriceForLowestPriceForDuplicateItems
+                importoption = CustomerProducts.DuplicateImportOptions.Minimum
             End If
             If frmImport.RadioLatest.Checked = True Then
-                importoption = CustomerProducts.DuplicateImportOptions.UseLastestPrice
+                importoption = CustomerProducts.DuplicateImportOptions.Latest
             End If
             Try
                 mCustomer.Products.ResetProductsFromHistory(importoption, chkOverride)

@@ -276,13 +276,13 @@ Public Class frmSalesReceipt
     ''' <summary>
     ''' Clicking a column header sorts the grid by that single column.
     ''' </summary>
-    Private Sub ug_InitializeLayout(ByVal sender As System.Object, ByVal e As Infragistics.Win.UltraWinGrid.InitializeLayoutEventArgs)
+    Private Sub ug_InitializeLayout(ByVal sender As System.Object, ByVal e As Infragistics.Win.UltraWinGrid.InitializeLayoutEventArgs) Handles ug.InitializeLayout
         e.Layout.Override.HeaderClickAction = Infragistics.Win.UltraWinGrid.HeaderClickAction.SortSingle
     End Sub
     ''' <summary>
     ''' Moving into the grid puts the first cell into edit.
     ''' </summary>
-    Private Sub ug_Enter(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ug_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles ug.Enter
         UltraGridHelper.activateFirstCell(ug, True)
     End Sub
 
