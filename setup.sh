@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
 # Installs what the build, the tests and the program need from Debian's packages. Safe to run twice.
 set -e
-PACKAGES="mono-complete libgdiplus xvfb xauth"
+PACKAGES="mono-complete libgdiplus xvfb xauth sqlite3"
 missing=""
 for p in $PACKAGES; do dpkg -s "$p" >/dev/null 2>&1 || missing="$missing $p"; done
 if [ -n "$missing" ]; then

@@ -70,7 +70,7 @@ Public Class ActiveConfig
             retVal = CType(Threading.Thread.GetData(ds), ActiveConfig)
 
             If retVal Is Nothing Then
-                retVal = CType(ActiveCache.Instance.Item(AddressOf ActiveConfig.FetchConfig), ActiveConfig)
+                retVal = CType(ActiveCache.Instance.Get(AddressOf ActiveConfig.FetchConfig), ActiveConfig)
                 Threading.Thread.SetData(ds, retVal)
             End If
 

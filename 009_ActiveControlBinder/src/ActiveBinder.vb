@@ -434,6 +434,7 @@ Public Class TextBoxConnector
         End If
 
         AddHandler mTextBox.Leave, AddressOf LeaveHandler
+        AddHandler mTextBox.Enter, AddressOf EnterHandler
 
         PropertyToControl()
 
@@ -479,6 +480,7 @@ Public Class TextBoxConnector
         End If
 
         AddHandler mTextBox.Leave, AddressOf LeaveHandler
+        AddHandler mTextBox.Enter, AddressOf EnterHandler
 
         PropertyToControl()
 
@@ -523,6 +525,7 @@ Public Class TextBoxConnector
         End If
 
         AddHandler mTextBox.Leave, AddressOf LeaveHandler
+        AddHandler mTextBox.Enter, AddressOf EnterHandler
 
         PropertyToControl()
 
@@ -673,6 +676,7 @@ Public Class TextBoxConnector
                     RemoveHandler mTextBox.TextChanged, AddressOf TextChangeHandler
                 End If
                 RemoveHandler mTextBox.Leave, AddressOf LeaveHandler
+                RemoveHandler mTextBox.Enter, AddressOf EnterHandler
                 Me.disposed = True
             Finally
                 MyBase.Dispose(disposing)

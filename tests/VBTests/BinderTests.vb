@@ -1,0 +1,183 @@
+Imports System.Windows.Forms
+Imports ActiveControlBinder
+Imports CSLA
+Imports Xunit
+
+''' <summary>
+''' The document forms' bindings (009_ActiveControlBinder) and the ship-to address list
+''' (006_ActiveListView), driven with small CSLA business objects.
+''' </summary>
+Public Class BinderTests
+
+    ''' <summary>
+    ''' A saved document with a required name.
+    ''' </summary>
+    Public Class Doc
+        Inherits ActiveBusinessBase
+
+        Private mName As String
+
+        Public Sub New(ByVal Name As String)
+            mName = Name
+            BrokenRules.SetTargetObject(Me)
+            BrokenRules.AddRule(AddressOf ActiveRules.Required, "Name", New RequiredRuleArgs("Name", "Name is required"))
+            BrokenRules.CheckRules()
+            MarkOld()
+        End Sub
+
+        Public Property Name() As String
+            Get
+                Return mName
+            End Get
+            Set(ByVal Value As String)
+                If mName <> Value Then
+                    mName = Value
+                    PropertyChange("Name", Value)
+                End If
+            End Set
+        End Property
+    End Class
+
+    Public Class Addr
+        Inherits ActiveBusinessBase
+
+        Private mID As Integer
+        Private mCity As String
+
+        Public Sub New(ByVal ID As Integer, ByVal City As String)
+            mID = ID
+            mCity = City
+            MarkOld()
+        End Sub
+
+        Public ReadOnly Property ID() As Integer
+            Get
+                Return mID
+            End Get
+        End Property
+
+        Public ReadOnly Property City() As String
+            Get
+                Return mCity
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' A sortable address list looked up by ID, as a customer's addresses are.
+    ''' </summary>
+    Public Class Addrs
+        Inherits ActiveBusinessCollectionBase
+
+        Public Sub New(ByVal ParamArray Items() As Addr)
+            AllowSort = True
+            For Each a As Addr In Items
+                List.Add(a)
+            Next
+        End Sub
+
+        Default Public ReadOnly Property Item(ByVal ID As String) As Addr
+            Get
+                For Each a As Addr In List
+                    If a.ID = CDbl(ID) Then Return a
+                Next
+                Return Nothing
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' Lets a test click a header.
+    ''' </summary>
+    Private Class AddressList
+        Inherits ActiveListView.ActiveListView
+
+        Public Sub ClickHeader(ByVal Column As Integer)
+            OnColumnClick(New ColumnClickEventArgs(Column))
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' The second column of the displayed rows, top to bottom.
+    ''' </summary>
+    Private Shared Function Cities(ByVal lv As ListView) As String
+        Dim s As String = ""
+        For Each r As ListViewItem In lv.Items
+            s &= IIf(s = "", "", ",") & r.SubItems(1).Text
+        Next
+        Return s
+    End Function
+
+    <Fact>
+    Public Sub DocumentFormBindingsFollowTheObject()
+        Dim d As New Doc("Ann")
+        Using f As New Form, tb As New TextBox, chk As New CheckBox, btn As New Button, m As New BinderManager(New ErrorProvider)
+            f.Controls.AddRange(New Control() {tb, chk, btn})
+            With m.Add(d, True, Nothing)
+                .Add(btn, "Enabled", "IsValid", "IsSavable")
+                .Add("IsDirty", chk)
+                .Add("Name", tb, "", False)
+            End With
+            Assert.Equal("Ann", tb.Text)
+            Assert.False(chk.Checked)
+            Assert.False(btn.Enabled)
+
+            tb.Text = "Bob"
+            Assert.Equal("Bob", d.Name)
+            Assert.True(chk.Checked)
+            Assert.True(btn.Enabled)
+
+            d.Name = "Cy"
+            Assert.Equal("Cy", tb.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BrokenRuleDisablesSaveAndShowsItsText()
+        Dim d As New Doc("Ann")
+        Using f As New Form, tb As New TextBox, btn As New Button, m As New BinderManager(New ErrorProvider)
+            f.Controls.AddRange(New Control() {tb, btn})
+            With m.Add(d, True, Nothing)
+                .Add(btn, "Enabled", "IsValid", "IsSavable")
+                .Add("Name", tb, "", False)
+            End With
+            tb.Text = ""
+            Assert.False(btn.Enabled)
+            Assert.Equal("Name is required", m.ErrorProvider.GetError(tb))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EnteringATextBoxSelectsItsText()
+        Using f As New Form, other As New TextBox, tb As New TextBox, m As New BinderManager
+            f.Controls.AddRange(New Control() {other, tb})
+            m.Add(New Doc("Ann")).Add("Name", tb, "", False)
+            f.ActiveControl = tb
+            Assert.Equal(3, tb.SelectionLength)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AddressListShowsFindsAndSortsOnHeaderClick()
+        Dim a As New Addrs(New Addr(1, "York"), New Addr(2, "Bath"), New Addr(3, "Ayr"))
+        Using lv As New AddressList
+            lv.View = View.Details
+            lv.AutoDiscover = False
+            lv.AllowUserSort = True
+            lv.KeyField = "ID"
+            lv.Columns.Add("ID", "ID", 50, HorizontalAlignment.Left, "", False)
+            lv.Columns.Add("City", "City", 100, HorizontalAlignment.Left, "", False)
+            lv.DataSource = a
+            Assert.Equal(3, lv.Items.Count)
+            Assert.Equal("Bath", lv.Items("2").SubItems(1).Text)
+
+            lv.ClickHeader(1)
+            Assert.Equal("Ayr,Bath,York", Cities(lv))
+            Assert.Equal(0, lv.Columns(1).ImageIndex)
+            lv.ClickHeader(1)
+            Assert.Equal("York,Bath,Ayr", Cities(lv))
+            Assert.Equal(1, lv.Columns(1).ImageIndex)
+        End Using
+    End Sub
+
+End Class
