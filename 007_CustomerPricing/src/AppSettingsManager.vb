@@ -448,9 +448,8 @@ Public Class AppSettingsManager
    End Function
 
    Public Function GetConfigurationFilePath() As String
-      Dim p As String = Assembly.GetEntryAssembly.CodeBase
-      p = p.Replace("file:///", "")
-      p = p.Replace("/", "\")
+      Dim p As String = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile
+      p = Path.ChangeExtension(p, Nothing)
       Return p
    End Function
 

@@ -557,7 +557,7 @@ Private Overloads Sub Fetch(ByVal Criteria As Object, Optional ByVal CloseConnec
 
 
     'First to do is open the Connection and begin the Session
-    QBUtil.OpenConnectionBeginSession(QBUtil.QBOpenFlagOptions.qbOpenDoNotCare, QBUtil.QBSessionEndOptions.qbDoNotSaveChanges)
+    QBUtil.OpenConnectionBeginSession(2, 1)
     ' A new request is begun on QBUtil before the customer query is appended to
     ' QBUtil.msgSetRequest.
     QBUtil.BeginNewQBRequest()

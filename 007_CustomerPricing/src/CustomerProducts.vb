@@ -190,7 +190,7 @@ Public Class CustomerProducts
         ' A session is opened only if none is running, but the Finally block ends it in every
         ' case, so a session the caller had open does not survive this call.
         If QBUtil.SessionBegun = False Then
-            QBUtil.OpenConnectionBeginSession(QBFileModes.qbFileOpenDoNotCare, ReportPeriods.All)
+            QBUtil.OpenConnectionBeginSession(2, 1)
         End If
         ' Starts an empty request set, so the invoice query appended next is the only request and
         ' its reply is response 0.
@@ -225,7 +225,7 @@ Public Class CustomerProducts
                 type = resp.Detail.Type.GetValue
                 ' Detail is cast to an invoice list only after both the response type and the
                 ' detail object type confirm invoices. Any other reply is skipped silently.
-                If (typeDetail = constants.ENResponseType.rtInvoiceQueryRs) And (type = ENObjectType.otInvoiceRet) Then
+                If (typeDetail = constants.ENResponseType.rtInvoiceQueryRs) And (type = ENObjectType.otInvoiceRetList) Then
 
                     Dim txnRetList As IInvoiceRetList
                     txnRetList = resp.Detail
@@ -401,7 +401,7 @@ skipItem:
                     typeDetail = resp.Type.GetValue()
                     Dim type As ENObjectType
                     type = resp.Detail.Type.GetValue
-                    If (typeDetail = constants.ENResponseType.rtSalesOrderQueryRs) And (type = ENObjectType.otSalesOrderRet) Then
+                    If (typeDetail = constants.ENResponseType.rtSalesOrderQueryRs) And (type = ENObjectType.otSalesOrderRetList) Then
 
                         Dim txnRetList As ISalesOrderRetList
                         txnRetList = resp.Detail
@@ -536,7 +536,7 @@ skipItem2:
                 typeDetail = resp.Type.GetValue()
                 Dim type As ENObjectType
                 type = resp.Detail.Type.GetValue
-                If (typeDetail = constants.ENResponseType.rtSalesReceiptQueryRs) And (type = ENObjectType.otSalesReceiptRet) Then
+                If (typeDetail = constants.ENResponseType.rtSalesReceiptQueryRs) And (type = ENObjectType.otSalesReceiptRetList) Then
 
                     Dim txnRetList As ISalesReceiptRetList
                     txnRetList = resp.Detail
@@ -685,7 +685,7 @@ skipItem3:
                     Else
                         ' Without Override, the existing child keeps its price and takes only the
                         ' last-purchased date from history.
-                        Item(QProduct.ProductID).mLastPurchased = CP.mLastPurchased
+                        Item(QProduct.ProductID).SetLastPurchased(QProduct.TxnDate)
                     End If
                 End If
 

@@ -288,10 +288,8 @@ Public Class DataUtil
 
     Public Shared Function GetDllLocation() As String
         Dim returnPath As String
-        returnPath = Reflection.Assembly.GetEntryAssembly.CodeBase
-        returnPath = returnPath.Replace("file:///", "")
-        returnPath = returnPath.Replace("/", "\")
-        returnPath = returnPath.Substring(0, returnPath.LastIndexOf("\")) & "\"
+        returnPath = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile
+        returnPath = Path.GetDirectoryName(returnPath) & Path.DirectorySeparatorChar
         Return returnPath
     End Function
 

@@ -18,6 +18,7 @@ Public Module QBUtil
     Public Enum QBConnectionStatusEnum
         Connected
         Disconnected
+        ENDED = Disconnected
     End Enum
 
     Public QBConnectionStatus As QBConnectionStatusEnum
@@ -86,6 +87,46 @@ Public Module QBUtil
     End Function
 
     Private mQBFileLocation As String
+
+    ''' <summary>
+    ''' Opens the connection under AppName and begins a session on the company QuickBooks has open,
+    ''' unless one has begun already. The message set uses the highest qbXML version the session
+    ''' supports (at most 4.0), and a changed company file path is saved as QBFileLocation. On
+    ''' failure the partial session is dropped and QBErrorConnectingEvent lets its handler ask for
+    ''' a retry; otherwise the status becomes ENDED and an ApplicationException carries the message.
+    ''' </summary>
+    Public Sub OpenConnectionBeginSession(ByVal ConnectionType As ENConnectionType, ByVal OpenMode As ENOpenMode)
+        If SessionBegun Then Exit Sub
+        Dim Retry As Boolean
+        Do
+            Try
+                If qbSessionManager Is Nothing Then qbSessionManager = New QBSessionManager
+                qbSessionManager.OpenConnection2("", AppName, ConnectionType)
+                qbSessionManager.BeginSession("", OpenMode)
+                SessionBegun = True
+                Dim Version As Double = Math.Min(VersionSupported(), 4.0)
+                msgSetRequest = qbSessionManager.CreateMsgSetRequest("US", CShort(GetMajorVersion(Version)), CShort(GetMinorVersion(Version)))
+                Dim FilePath As String = qbSessionManager.GetCurrentCompanyFileName()
+                If FilePath <> GetQBFileLocation() Then SaveQBFileLocation(FilePath)
+                OnQBConnectionStatusChanged(QBConnectionStatusEnum.Connected)
+                Exit Sub
+            Catch ex As Exception
+                Try
+                    If SessionBegun Then qbSessionManager.EndSession()
+                    qbSessionManager.CloseConnection()
+                Catch
+                End Try
+                SessionBegun = False
+                qbSessionManager = Nothing
+                Retry = False
+                RaiseEvent QBErrorConnectingEvent(Retry, ex.Message)
+                If Not Retry Then
+                    OnQBConnectionStatusChanged(QBConnectionStatusEnum.ENDED)
+                    Throw New ApplicationException(ex.Message, ex)
+                End If
+            End Try
+        Loop
+    End Sub
 
     ''' <summary>
     ''' Ends the session before closing the connection. SessionBegun is cleared and the manager

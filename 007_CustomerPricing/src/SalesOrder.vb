@@ -524,7 +524,7 @@ Public Class SalesReceipt
     Public Sub Update(ByVal Customer As Customer)
         ' Opens the connection and session before the first request; both exit paths below end
         ' with EndSessionCloseConnection.
-        QBUtil.OpenConnectionBeginSession(QBEditingMode.qbEdittingMode, 1)
+        QBUtil.OpenConnectionBeginSession(2, 1)
         QBUtil.BeginNewQBRequest()
         Dim ReceiptID As String
         Try
@@ -893,6 +893,514 @@ Public Class SalesOrderItems
     End Sub
 
 
+#End Region
+
+End Class
+
+#End Region
+
+#Region " Sales Order "
+
+''' <summary>
+''' Sales order built like Invoice: header fields copied from the customer, an observed list of
+''' SalesOrderItems whose changes OnNotification prices and totals, and Update, which posts the
+''' order to QuickBooks as one SalesOrderAdd request.
+''' </summary>
+<Serializable()> _
+Public Class SalesOrder
+    Inherits CSLA.ActiveBusinessBase
+
+    Private mTxnDate As Date = Now
+    Private mRefNumber As String = ""
+    Private mBAddress1 As String = ""
+    Private mBAddress2 As String = ""
+    Private mBAddress3 As String = ""
+    Private mBCity As String = ""
+    Private mBState As String = ""
+    Private mBPostalCode As String = ""
+    Private mBCountry As String = ""
+    Private mSAddress1 As String = ""
+    Private mSAddress2 As String = ""
+    Private mSAddress3 As String = ""
+    Private mSCity As String = ""
+    Private mSState As String = ""
+    Private mSPostalCode As String = ""
+    Private mSCountry As String = ""
+    Private mTermsRef As String = ""
+    Private mSalesRepRef As String = ""
+    Private mShipDate As Date = Now
+    Private mShipMethodRef As String = ""
+    Private mPO As String = ""
+    <NotUndoable()> Private mCustomer As Customer
+    <AutoObserve(), AutoDispose()> _
+    Private mLineItems As SalesOrderItems = SalesOrderItems.NewSalesOrderItems
+
+#Region " Business Methods "
+
+    ''' <summary>
+    ''' Sum of the line Totals, leaving out subtotal, payment and discount lines as Invoice does.
+    ''' </summary>
+    Public ReadOnly Property Total() As Double
+        Get
+            Dim dTotal As Double
+            For Each item As SalesOrderItem In mLineItems
+                If item.ItemType <> Structures.ProductType.Subtotal AndAlso item.ItemType <> Structures.ProductType.Payment AndAlso item.ItemType <> Structures.ProductType.Discount Then
+                    dTotal += item.Total
+                End If
+            Next
+            Return dTotal
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Every setter stores the value and raises PropertyChange only when it differs.
+    ''' </summary>
+    Public Property TxnDate() As Date
+        Get
+            Return mTxnDate
+        End Get
+        Set(ByVal Value As Date)
+            If mTxnDate <> Value Then
+                mTxnDate = Value
+                PropertyChange("TxnDate", mTxnDate)
+            End If
+        End Set
+    End Property
+    Public Property RefNumber() As String
+        Get
+            Return mRefNumber
+        End Get
+        Set(ByVal Value As String)
+            If mRefNumber <> Value Then
+                mRefNumber = Value
+                PropertyChange("RefNumber", mRefNumber)
+            End If
+        End Set
+    End Property
+    Public Property BAddress1() As String
+        Get
+            Return mBAddress1
+        End Get
+        Set(ByVal Value As String)
+            If mBAddress1 <> Value Then
+                mBAddress1 = Value
+                PropertyChange("BAddress1", mBAddress1)
+            End If
+        End Set
+    End Property
+    Public Property BAddress2() As String
+        Get
+            Return mBAddress2
+        End Get
+        Set(ByVal Value As String)
+            If mBAddress2 <> Value Then
+                mBAddress2 = Value
+                PropertyChange("BAddress2", mBAddress2)
+            End If
+        End Set
+    End Property
+    Public Property BCity() As String
+        Get
+            Return mBCity
+        End Get
+        Set(ByVal Value As String)
+            If mBCity <> Value Then
+                mBCity = Value
+                PropertyChange("BCity", mBCity)
+            End If
+        End Set
+    End Property
+    Public Property BState() As String
+        Get
+            Return mBState
+        End Get
+        Set(ByVal Value As String)
+            If mBState <> Value Then
+                mBState = Value
+                PropertyChange("BState", mBState)
+            End If
+        End Set
+    End Property
+    Public Property BPostalCode() As String
+        Get
+            Return mBPostalCode
+        End Get
+        Set(ByVal Value As String)
+            If mBPostalCode <> Value Then
+                mBPostalCode = Value
+                PropertyChange("BPostalCode", mBPostalCode)
+            End If
+        End Set
+    End Property
+    Public Property SAddress1() As String
+        Get
+            Return mSAddress1
+        End Get
+        Set(ByVal Value As String)
+            If mSAddress1 <> Value Then
+                mSAddress1 = Value
+                PropertyChange("SAddress1", mSAddress1)
+            End If
+        End Set
+    End Property
+    Public Property SAddress2() As String
+        Get
+            Return mSAddress2
+        End Get
+        Set(ByVal Value As String)
+            If mSAddress2 <> Value Then
+                mSAddress2 = Value
+                PropertyChange("SAddress2", mSAddress2)
+            End If
+        End Set
+    End Property
+    Public Property SAddress3() As String
+        Get
+            Return mSAddress3
+        End Get
+        Set(ByVal Value As String)
+            If mSAddress3 <> Value Then
+                mSAddress3 = Value
+                PropertyChange("SAddress3", mSAddress3)
+            End If
+        End Set
+    End Property
+    Public Property SCity() As String
+        Get
+            Return mSCity
+        End Get
+        Set(ByVal Value As String)
+            If mSCity <> Value Then
+                mSCity = Value
+                PropertyChange("SCity", mSCity)
+            End If
+        End Set
+    End Property
+    Public Property SState() As String
+        Get
+            Return mSState
+        End Get
+        Set(ByVal Value As String)
+            If mSState <> Value Then
+                mSState = Value
+                PropertyChange("SState", mSState)
+            End If
+        End Set
+    End Property
+    Public Property SPostalCode() As String
+        Get
+            Return mSPostalCode
+        End Get
+        Set(ByVal Value As String)
+            If mSPostalCode <> Value Then
+                mSPostalCode = Value
+                PropertyChange("SPostalCode", mSPostalCode)
+            End If
+        End Set
+    End Property
+    Public Property SCountry() As String
+        Get
+            Return mSCountry
+        End Get
+        Set(ByVal Value As String)
+            If mSCountry <> Value Then
+                mSCountry = Value
+                PropertyChange("SCountry", mSCountry)
+            End If
+        End Set
+    End Property
+    ''' <summary>
+    ''' TermsRef, SalesRepRef and ShipMethodRef hold ListIDs; Update sends each only when set.
+    ''' </summary>
+    Public Property TermsRef() As String
+        Get
+            Return mTermsRef
+        End Get
+        Set(ByVal Value As String)
+            If mTermsRef <> Value Then
+                mTermsRef = Value
+                PropertyChange("TermsRef", mTermsRef)
+            End If
+        End Set
+    End Property
+    Public Property SalesRepRef() As String
+        Get
+            Return mSalesRepRef
+        End Get
+        Set(ByVal Value As String)
+            If mSalesRepRef <> Value Then
+                mSalesRepRef = Value
+                PropertyChange("SalesRepRef", mSalesRepRef)
+            End If
+        End Set
+    End Property
+    Public Property ShipDate() As Date
+        Get
+            Return mShipDate
+        End Get
+        Set(ByVal Value As Date)
+            If mShipDate <> Value Then
+                mShipDate = Value
+                PropertyChange("ShipDate", mShipDate)
+            End If
+        End Set
+    End Property
+    Public Property ShipMethodRef() As String
+        Get
+            Return mShipMethodRef
+        End Get
+        Set(ByVal Value As String)
+            If mShipMethodRef <> Value Then
+                mShipMethodRef = Value
+                PropertyChange("ShipMethodRef", mShipMethodRef)
+            End If
+        End Set
+    End Property
+    Public Property PO() As String
+        Get
+            Return mPO
+        End Get
+        Set(ByVal Value As String)
+            If mPO <> Value Then
+                mPO = Value
+                PropertyChange("PO", mPO)
+            End If
+        End Set
+    End Property
+    Public ReadOnly Property LineItems() As SalesOrderItems
+        Get
+            Return mLineItems
+        End Get
+    End Property
+#End Region
+
+#Region " Validation "
+    ''' <summary>
+    ''' An order needs at least one line, and every line must be valid.
+    ''' </summary>
+    Public Overrides ReadOnly Property IsValid() As Boolean
+        Get
+            Return MyBase.IsValid AndAlso mLineItems.IsValid AndAlso mLineItems.Count > 0
+        End Get
+    End Property
+    Public Overrides ReadOnly Property IsDirty() As Boolean
+        Get
+            Return MyBase.IsDirty OrElse mLineItems.IsDirty
+        End Get
+    End Property
+#End Region
+
+#Region " Factory "
+    ''' <summary>
+    ''' An order with no customer, used for an empty grid.
+    ''' </summary>
+    Public Shared Function NewSalesOrder() As SalesOrder
+        Return New SalesOrder
+    End Function
+    Public Shared Function NewSalesOrder(ByVal Customer As Customer) As SalesOrder
+        Return New SalesOrder(Customer)
+    End Function
+    Private Sub New()
+        MarkAsChild()
+        MarkOld()
+    End Sub
+    ''' <summary>
+    ''' Copies the customer's addresses into the fields, so no events fire while it is built.
+    ''' </summary>
+    Private Sub New(ByVal Customer As Customer)
+        mCustomer = Customer
+        mBAddress1 = Customer.BAddress1
+        mBAddress2 = Customer.BAddress2
+        mBAddress3 = Customer.BAddress3
+        mBCity = Customer.BCity
+        mBState = Customer.BState
+        mBCountry = Customer.BCountry
+        mBPostalCode = Customer.BPostalCode
+        mSAddress1 = Customer.SAddress1
+        mSAddress2 = Customer.SAddress2
+        mSAddress3 = Customer.SAddress3
+        mSCity = Customer.SCity
+        mSState = Customer.SState
+        mSCountry = Customer.SCountry
+        mSPostalCode = Customer.SPostalCode
+        mLineItems = SalesOrderItems.NewSalesOrderItems
+        MarkAsChild()
+        MarkOld()
+        RegisterToObjects()
+    End Sub
+#End Region
+
+#Region " Datasource support "
+    ''' <summary>
+    ''' Posts the order as one SalesOrderAdd request with the same fields and lines as
+    ''' Invoice.Update, marks it old when QuickBooks returns it, then asks QuickBooks to show it
+    ''' when the version allows. The session is closed on both paths.
+    ''' </summary>
+    Public Sub Update(ByVal Customer As Customer)
+        QBUtil.OpenConnectionBeginSession(2, 1)
+        QBUtil.BeginNewQBRequest()
+        Try
+            Dim OrderAdd As ISalesOrderAdd = QBUtil.msgSetRequest.AppendSalesOrderAddRq
+            OrderAdd.CustomerRef.ListID.SetValue(Customer.ID)
+            OrderAdd.TxnDate.SetValue(mTxnDate)
+            If mRefNumber <> "" Then OrderAdd.RefNumber.SetValue(mRefNumber)
+            OrderAdd.BillAddress.Addr1.SetValue(mBAddress1)
+            OrderAdd.BillAddress.Addr2.SetValue(mBAddress2)
+            OrderAdd.BillAddress.Addr3.SetValue(mBAddress3)
+            OrderAdd.BillAddress.City.SetValue(mBCity)
+            OrderAdd.BillAddress.State.SetValue(mBState)
+            OrderAdd.BillAddress.PostalCode.SetValue(mBPostalCode)
+            OrderAdd.BillAddress.Country.SetValue(mBCountry)
+            OrderAdd.ShipAddress.Addr1.SetValue(mSAddress1)
+            OrderAdd.ShipAddress.Addr2.SetValue(mSAddress2)
+            OrderAdd.ShipAddress.Addr3.SetValue(mSAddress3)
+            OrderAdd.ShipAddress.City.SetValue(mSCity)
+            OrderAdd.ShipAddress.State.SetValue(mSState)
+            OrderAdd.ShipAddress.PostalCode.SetValue(mSPostalCode)
+            OrderAdd.ShipAddress.Country.SetValue(mSCountry)
+            OrderAdd.PONumber.SetValue(mPO)
+            If mTermsRef <> "" Then OrderAdd.TermsRef.ListID.SetValue(mTermsRef)
+            If mSalesRepRef <> "" Then OrderAdd.SalesRepRef.ListID.SetValue(mSalesRepRef)
+            If mShipDate <> CDate(Nothing) Then OrderAdd.ShipDate.SetValue(mShipDate)
+            If mShipMethodRef <> "" Then OrderAdd.ShipMethodRef.ListID.SetValue(mShipMethodRef)
+
+            For Each item As SalesOrderItem In mLineItems
+                ' Lines whose ItemID was never set are left out; subtotal lines send no amount
+                ' or quantity, other lines send the line Total as Amount.
+                If item.ItemID > "" Then
+                    Dim ItemLine As ISalesOrderLineAdd = OrderAdd.ORSalesOrderLineAddList.Append.SalesOrderLineAdd
+                    ItemLine.ItemRef.ListID.SetValue(item.ItemID)
+                    If item.ItemType <> Structures.ProductType.Subtotal Then
+                        ItemLine.Amount.SetValue(item.Total)
+                        ItemLine.Quantity.SetValue(item.Qty)
+                    End If
+                    ItemLine.Desc.SetValue(item.Description)
+                End If
+            Next
+
+            Dim Response As IResponse = QBUtil.GetQBResponse(0)
+            If Not Response Is Nothing AndAlso Not Response.Detail Is Nothing Then
+                Dim OrderRet As ISalesOrderRet = CType(Response.Detail, ISalesOrderRet)
+                MarkOld()
+                QBUtil.BeginNewQBRequest()
+                If QBUtil.VersionSupported >= 3 AndAlso Not OrderRet.TxnID Is Nothing Then
+                    Dim DisplayRq As ITxnDisplayMod = QBUtil.msgSetRequest.AppendTxnDisplayModRq()
+                    DisplayRq.TxnDisplayModType.SetValue(ENTxnDisplayModType.tdmtSalesOrder)
+                    DisplayRq.TxnID.SetValue(OrderRet.TxnID.GetValue)
+                    Response = QBUtil.GetQBResponse(0)
+                End If
+            End If
+            QBUtil.EndSessionCloseConnection()
+        Catch ex As Exception
+            QBUtil.EndSessionCloseConnection()
+            Throw ex
+        End Try
+    End Sub
+#End Region
+
+#Region " PricingOnTheFly Support "
+    ''' <summary>
+    ''' As in Invoice: a new ItemID fills type, price (customer's, else list) and description; a
+    ''' changed Amount may add or update the customer's price per PricingDetection; then the
+    ''' subtotals and Total follow.
+    ''' </summary>
+    Protected Overrides Sub OnNotification(ByVal Evt As EventBase)
+        Dim e As ObserverEvent = DirectCast(Evt, ObserverEvent)
+        If TypeOf e.Source Is SalesOrderItem Then
+            Dim orderItem As SalesOrderItem = CType(e.Source, SalesOrderItem)
+            If e.Name = "ItemID" And orderItem.ItemType <> Structures.ProductType.Subtotal Then
+                Dim product As CustomerProduct = mCustomer.Products.Item(e.Value)
+                orderItem.ItemType = CType(LookupLists.ProductList(False).Item(e.Value).ProductType, Structures.ProductType)
+                If Not product Is Nothing Then
+                    orderItem.Amount = product.Price
+                Else
+                    orderItem.Amount = LookupLists.ProductList(False).Item(e.Value).Price
+                End If
+                orderItem.Description = LookupLists.ProductList(False).Item(e.Value).Description
+            End If
+            If e.Name = "Amount" And orderItem.ItemType <> Structures.ProductType.Subtotal Then
+                Dim prcLast As CustomerProduct
+                If mCustomer.Products.Contains(orderItem.ItemID) Then prcLast = mCustomer.Products.Item(orderItem.ItemID)
+                If (Not prcLast Is Nothing AndAlso prcLast.Price <> orderItem.Amount) _
+                OrElse (prcLast Is Nothing AndAlso LookupLists.ProductList(False).Item(orderItem.ItemID).Price <> orderItem.Amount) Then
+                    Dim bAdd As Boolean = False
+                    Select Case Configuration.PricingDetection
+                        Case Configuration.DetectionOption.Automatic
+                            bAdd = True
+                        Case Configuration.DetectionOption.Prompt
+                            If MsgBox("Do you want to add this price to the customer price list?", MsgBoxStyle.YesNo, "QB Customer Price List") = MsgBoxResult.Yes Then
+                                bAdd = True
+                            End If
+                    End Select
+                    If bAdd Then
+                        If Not prcLast Is Nothing Then
+                            prcLast.Price = orderItem.Amount
+                        Else
+                            prcLast = CustomerProduct.NewCustomerProduct()
+                            prcLast.ProductID = orderItem.ItemID
+                            prcLast.Price = orderItem.Amount
+                            prcLast.SetLastPurchased(CDate(TxnDate.ToShortDateString))
+                            mCustomer.Products.DoAdd(prcLast)
+                        End If
+                    End If
+                End If
+            End If
+            RecalculateSubtotal(orderItem)
+            NotifyEvent("Total", Total)
+        End If
+
+        ' A collection event does not say which line changed, so every subtotal is rebuilt.
+        If TypeOf e.Source Is SalesOrderItems Then
+            RecalculateSubtotal(Nothing)
+            NotifyEvent("Total", Total)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' As in Invoice: Nothing rebuilds every subtotal, a subtotal line recomputes itself, any
+    ''' other line updates the first subtotal after it.
+    ''' </summary>
+    Private Sub RecalculateSubtotal(ByVal changedItem As SalesOrderItem)
+        Dim counter, impact As Integer
+        Dim subtotal As Double = 0
+        Dim it As SalesOrderItem
+        If Not changedItem Is Nothing Then impact = mLineItems.IndexOf(changedItem)
+
+        If changedItem Is Nothing Then
+            For counter = 0 To mLineItems.Count - 1
+                it = mLineItems(counter)
+                If it.ItemType = Structures.ProductType.Subtotal Then
+                    it.Amount = subtotal
+                    subtotal = 0
+                Else
+                    subtotal += it.Total
+                End If
+            Next
+        ElseIf changedItem.ItemType = Structures.ProductType.Subtotal Then
+            For counter = 0 To impact - 1
+                it = mLineItems(counter)
+                If it.ItemType = Structures.ProductType.Subtotal Then
+                    subtotal = 0
+                Else
+                    subtotal += it.Total
+                End If
+            Next
+            changedItem.Amount = subtotal
+            changedItem.Description = LookupLists.ProductList(False).Item(changedItem.ItemID).Description
+        Else
+            For counter = 0 To mLineItems.Count - 1
+                it = mLineItems(counter)
+                If it.ItemType = Structures.ProductType.Subtotal And counter < impact Then
+                    subtotal = 0
+                ElseIf it.ItemType = Structures.ProductType.Subtotal And counter > impact Then
+                    it.Amount = subtotal
+                    Exit For
+                Else
+                    subtotal += it.Total
+                End If
+            Next
+        End If
+    End Sub
 #End Region
 
 End Class
