@@ -56,7 +56,7 @@ End Class
 <Serializable()> _
 Public Class ActiveReadOnlyCollectionBase
   Inherits ReadOnlyCollectionBase
-  Implements Observer.IObservable, Observer.ISubscriber, Observer.IPublisher
+  Implements Observer.IObservable, Observer.ISubscriber, Observer.IPublisher, IDisposable
 
   Private mObservers As New ObserverQueue
 
@@ -84,6 +84,14 @@ Public Class ActiveReadOnlyCollectionBase
 
   Private Sub ISubscriber_ChannelNotification(ByVal Evt As Observer.ChannelEvent) Implements Observer.ISubscriber.ChannelNotification
     ChannelNotification(Evt)
+  End Sub
+
+  ''' <summary>
+  ''' Drops the observers and leaves every event channel.
+  ''' </summary>
+  Public Sub Dispose() Implements IDisposable.Dispose
+    mObservers.Dispose()
+    Observer.EventChannels.UnregisterAll(Me)
   End Sub
 
 End Class
