@@ -6,6 +6,6 @@ cd "$(dirname "$0")" || exit 1
 export QBFC_COMPANY_FILE="${QBFC_COMPANY_FILE:-$HOME/PowerPack/Company.xml}"
 mkdir -p "$(dirname "$QBFC_COMPANY_FILE")"
 [ -f "$QBFC_COMPANY_FILE" ] || cp stubs/QBFC4Lib/SampleCompany.xml "$QBFC_COMPANY_FILE"
-export MONO_IOMAP=all
+export MONO_IOMAP=all LANG="${LANG:-en_US.UTF-8}"
 run="mono bin/WeldavanPowerPack/WeldavanPowerPack.exe"
 if [ -n "$DISPLAY" ]; then exec $run; else exec xvfb-run -a $run; fi

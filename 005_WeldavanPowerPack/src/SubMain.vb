@@ -44,6 +44,8 @@ Module SubMain
             Exit Sub
         Else
             If frm.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then
+                ' The tray form was built with its icon showing; disposing it takes the icon away.
+                frm1.Dispose()
                 Application.Exit()
                 Exit Sub
             Else

@@ -20,8 +20,12 @@ Module Util
                 End If
             Next
             ' Any earlier binding for this property was removed above, since Windows Forms rejects
-            ' two bindings on one property.
-            control.DataBindings.Add(propertyName, dataSource, dataMember)
+            ' two bindings on one property. A combo with nothing selected writes "" to the property,
+            ' and "" shows as no selection (a combo is cleared first: under Mono it keeps its old
+            ' selection when the new value matches no entry).
+            If TypeOf control Is ComboBox Then CType(control, ComboBox).SelectedIndex = -1
+            b = control.DataBindings.Add(propertyName, dataSource, dataMember, False, DataSourceUpdateMode.OnValidation, "")
+            b.DataSourceNullValue = ""
         Catch ex As Exception
             MsgBox("Error binding: " & ex.Message & vbCrLf & _
                    "Control Name: " & control.Name & vbCrLf & _

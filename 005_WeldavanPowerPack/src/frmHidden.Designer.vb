@@ -7,6 +7,9 @@ Partial Class frmHidden
             If Not (components Is Nothing) Then
                 components.Dispose()
             End If
+            ' Mono's NotifyIcon does not join the container it is given, so the tray icon is
+            ' disposed here; a tray icon left to the finalizer hangs the exit.
+            NotifyIcon1.Dispose()
 
             If Not (Globals.GCustomerList Is Nothing) Then
                 Globals.GCustomerList.Dispose()

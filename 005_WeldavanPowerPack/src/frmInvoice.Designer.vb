@@ -149,6 +149,7 @@ Partial Class frmInvoice
         Me.dtpTxnDate.Format = System.Windows.Forms.DateTimePickerFormat.Short
         Me.dtpTxnDate.Location = New System.Drawing.Point(601, 32)
         Me.dtpTxnDate.Name = "dtpTxnDate"
+        Me.dtpTxnDate.ShowCheckBox = True
         Me.dtpTxnDate.Size = New System.Drawing.Size(113, 20)
         Me.dtpTxnDate.TabIndex = 1
         '
@@ -375,6 +376,7 @@ Partial Class frmInvoice
         Me.dtpShipDate.Format = System.Windows.Forms.DateTimePickerFormat.Short
         Me.dtpShipDate.Location = New System.Drawing.Point(264, 255)
         Me.dtpShipDate.Name = "dtpShipDate"
+        Me.dtpShipDate.ShowCheckBox = True
         Me.dtpShipDate.Size = New System.Drawing.Size(113, 20)
         Me.dtpShipDate.TabIndex = 7
         Me.dtpShipDate.TabStop = False

@@ -155,6 +155,7 @@ Partial Class frmSalesOrder
         Me.dtpTxnDate.Format = System.Windows.Forms.DateTimePickerFormat.Short
         Me.dtpTxnDate.Location = New System.Drawing.Point(601, 32)
         Me.dtpTxnDate.Name = "dtpTxnDate"
+        Me.dtpTxnDate.ShowCheckBox = True
         Me.dtpTxnDate.Size = New System.Drawing.Size(113, 20)
         Me.dtpTxnDate.TabIndex = 1
         '
@@ -381,6 +382,7 @@ Partial Class frmSalesOrder
         Me.dtpShipDate.Format = System.Windows.Forms.DateTimePickerFormat.Short
         Me.dtpShipDate.Location = New System.Drawing.Point(264, 255)
         Me.dtpShipDate.Name = "dtpShipDate"
+        Me.dtpShipDate.ShowCheckBox = True
         Me.dtpShipDate.Size = New System.Drawing.Size(113, 20)
         Me.dtpShipDate.TabIndex = 7
         Me.dtpShipDate.TabStop = False

@@ -117,6 +117,7 @@ Partial Class frmSalesReceipt
         Me.dtpTxnDate.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtpTxnDate.Location = New System.Drawing.Point(601, 32)
         Me.dtpTxnDate.Name = "dtpTxnDate"
+        Me.dtpTxnDate.ShowCheckBox = True
         Me.dtpTxnDate.Size = New System.Drawing.Size(113, 20)
         Me.dtpTxnDate.TabIndex = 1
         '

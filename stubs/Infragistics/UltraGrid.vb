@@ -17,6 +17,7 @@ Namespace Infragistics.Win.UltraWinGrid
         Private mOrder As New ArrayList
         Private mSort As New List(Of SortKey)
         Private mBeginningEdit As Boolean
+        Private mFocused As Boolean
 
         Private Class SortKey
             Public Column As UltraGridColumn
@@ -353,8 +354,9 @@ Namespace Infragistics.Win.UltraWinGrid
         End Sub
 
         ''' <summary>
-        ''' Under Mono, moving the focus to the cell editor raises Enter on the grid again; that is not
-        ''' the focus entering the grid, so it is not passed on.
+        ''' Under Mono, moving the focus to the cell editor, and back when the edit ends, raises Enter
+        ''' on the grid again; that is not the focus entering the grid, so only the first Enter after a
+        ''' Leave is passed on.
         ''' </summary>
         Public Overrides Function BeginEdit(ByVal selectAll As Boolean) As Boolean
             mBeginningEdit = True
@@ -366,7 +368,13 @@ Namespace Infragistics.Win.UltraWinGrid
         End Function
 
         Protected Overrides Sub OnEnter(ByVal e As EventArgs)
-            If Not mBeginningEdit Then MyBase.OnEnter(e)
+            If Not mBeginningEdit AndAlso Not mFocused Then MyBase.OnEnter(e)
+            mFocused = True
+        End Sub
+
+        Protected Overrides Sub OnLeave(ByVal e As EventArgs)
+            mFocused = False
+            MyBase.OnLeave(e)
         End Sub
 
         Protected Overrides Sub OnCellValueNeeded(ByVal e As DataGridViewCellValueEventArgs)
@@ -383,8 +391,9 @@ Namespace Infragistics.Win.UltraWinGrid
         End Sub
 
         ''' <summary>
-        ''' Writes an edit to the item. A first entry in the add-row adds an item to the list. The
-        ''' rows are re-read after the edit ends, since one property can change others.
+        ''' Writes an edit to the item. A first entry in the add-row adds an item to the list, and the
+        ''' cell the user moved to follows it to the new row. The rows are re-read after the edit ends,
+        ''' since one property can change others.
         ''' </summary>
         Protected Overrides Sub OnCellValuePushed(ByVal e As DataGridViewCellValueEventArgs)
             MyBase.OnCellValuePushed(e)
@@ -404,7 +413,7 @@ Namespace Infragistics.Win.UltraWinGrid
             End Try
             Later(Sub()
                       RefreshRows()
-                      If added Then ActivateAt(New UltraGridRow(Me, mLayout.Bands(0), item), column)
+                      If added Then ActivateAt(New UltraGridRow(Me, mLayout.Bands(0), item), Nothing)
                   End Sub)
         End Sub
 
