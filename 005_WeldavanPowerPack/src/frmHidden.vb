@@ -21,9 +21,10 @@ Public Class frmHidden
     End Sub
 
     ''' <summary>
-    ''' Hiding on load keeps only the tray icon visible. The form is also set to start minimized.
+    ''' Hiding once shown keeps only the tray icon visible (a Hide during Load is undone by Show). The
+    ''' form is also set to start minimized.
     ''' </summary>
-    Private Sub frmHidden_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmHidden_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         Me.Hide()
     End Sub
 
