@@ -93,15 +93,20 @@ Public Module QBUtil
     ''' unless one has begun already. The message set uses the highest qbXML version the session
     ''' supports (at most 4.0), and a changed company file path is saved as QBFileLocation. On
     ''' failure the partial session is dropped and QBErrorConnectingEvent lets its handler ask for
-    ''' a retry; otherwise the status becomes ENDED and an ApplicationException carries the message.
+    ''' a retry; its Message is "RunFix" when the connection itself could not be opened, else the
+    ''' exception's text. Without a retry the status becomes ENDED and an ApplicationException
+    ''' carries the exception's text.
     ''' </summary>
     Public Sub OpenConnectionBeginSession(ByVal ConnectionType As ENConnectionType, ByVal OpenMode As ENOpenMode)
         If SessionBegun Then Exit Sub
         Dim Retry As Boolean
+        Dim Connected As Boolean
         Do
             Try
+                Connected = False
                 If qbSessionManager Is Nothing Then qbSessionManager = New QBSessionManager
                 qbSessionManager.OpenConnection2("", AppName, ConnectionType)
+                Connected = True
                 qbSessionManager.BeginSession("", OpenMode)
                 SessionBegun = True
                 Dim Version As Double = Math.Min(VersionSupported(), 4.0)
@@ -119,7 +124,7 @@ Public Module QBUtil
                 SessionBegun = False
                 qbSessionManager = Nothing
                 Retry = False
-                RaiseEvent QBErrorConnectingEvent(Retry, ex.Message)
+                RaiseEvent QBErrorConnectingEvent(Retry, IIf(Connected, ex.Message, "RunFix"))
                 If Not Retry Then
                     OnQBConnectionStatusChanged(QBConnectionStatusEnum.ENDED)
                     Throw New ApplicationException(ex.Message, ex)

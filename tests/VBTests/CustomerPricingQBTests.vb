@@ -38,18 +38,22 @@ Public Class CustomerPricingQBTests
         Dim handler As QBUtil.QBErrorConnectingEventEventHandler =
             Sub(ByRef retry As Boolean, ByVal message As String)
                 messages.Add(message)
-                If messages.Count = 2 Then Environment.SetEnvironmentVariable("QBFC_COMPANY_FILE", file) : retry = True
+                If messages.Count = 2 Then Environment.SetEnvironmentVariable("QBFC_COMPANY_FILE", file & ".missing") : retry = True
+                If messages.Count = 3 Then Environment.SetEnvironmentVariable("QBFC_COMPANY_FILE", file) : retry = True
             End Sub
         AddHandler QBUtil.QBErrorConnectingEvent, handler
         Try
-            Assert.Throws(Of ApplicationException)(Sub() QBUtil.OpenConnectionBeginSession(2, 1))
+            Dim ex As ApplicationException = Assert.Throws(Of ApplicationException)(Sub() QBUtil.OpenConnectionBeginSession(2, 1))
+            Assert.Contains("not set", ex.Message)
             Assert.Equal(QBUtil.QBConnectionStatusEnum.ENDED, QBUtil.QBConnectionStatus)
             Assert.False(QBUtil.SessionBegun)
             QBUtil.OpenConnectionBeginSession(2, 1)
         Finally
             RemoveHandler QBUtil.QBErrorConnectingEvent, handler
         End Try
-        Assert.Equal(2, messages.Count)
+        ' The connection itself failing asks for the fix; a missing company file says why.
+        Assert.Equal({"RunFix", "RunFix"}, messages.Take(2))
+        Assert.StartsWith("QuickBooks could not open the company file", messages(2))
         Assert.True(QBUtil.SessionBegun)
         Assert.Equal(QBUtil.QBConnectionStatusEnum.Connected, QBUtil.QBConnectionStatus)
     End Sub
