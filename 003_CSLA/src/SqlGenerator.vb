@@ -114,7 +114,56 @@ Public Class SqlGenerator
         End If
     End Function
 
+    ''' <summary>
+    ''' One column per DBField, typed from the field's type; DBRequired and DBPrimaryKey columns
+    ''' are not null, and the DBPrimaryKey columns make the primary key.
+    ''' </summary>
     Public Shared Function GetCreateTableSQL(ByVal obj As Object) As String
+
+        Dim objType As Type
+        Dim fld As FieldInfo
+        Dim fldAttr As Attribute
+        Dim fldDBAttr As DBField
+        Dim strSQL As String
+        Dim strKeys As String = ""
+        Dim strTableName As String
+        Dim blnFirst As Boolean = True
+
+        strTableName = GetQualifiedTableName(obj)
+
+        If strTableName = "" Then
+            Throw New Exception("Attribute <DBTable> has not been set")
+        Else
+            strSQL = "create table " & strTableName & " ("
+
+            objType = obj.GetType()
+
+            Do
+                For Each fld In objType.GetFields(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance)
+                    If fld.DeclaringType Is objType Then
+                        For Each fldAttr In fld.GetCustomAttributes(GetType(DBField), False)
+                            fldDBAttr = CType(fldAttr, DBField)
+                            If Not blnFirst Then strSQL &= ", "
+                            strSQL &= fldDBAttr.Name & " " & GetColumnTypeSQL(fld)
+
+                            If TypeOf fldAttr Is DBRequired Or TypeOf fldAttr Is DBPrimaryKey Then strSQL &= " not null"
+
+                            If TypeOf fldAttr Is DBPrimaryKey Then
+                                If strKeys <> "" Then strKeys &= ", "
+                                strKeys &= fldDBAttr.Name
+                            End If
+
+                            If blnFirst Then blnFirst = False
+
+                        Next
+                    End If
+                Next
+                objType = objType.BaseType
+            Loop Until objType Is GetType(Object)
+            If strKeys <> "" Then strSQL &= ", primary key (" & strKeys & ")"
+            strSQL &= ");"
+            Return strSQL
+        End If
     End Function
 
     Public Shared Function GetSelectSQL(ByVal obj As Object, Optional ByVal WhereSQL As String = "") As String
@@ -345,7 +394,40 @@ Public Class SqlGenerator
 
     End Function
 
-    Private Shared Function GetValueSQL(ByVal fld As FieldInfo, ByVal obj As Object) As String
+    ''' <summary>
+    ''' The SQL Server column type for a field, told apart in the same order as GetValueSQL.
+    ''' </summary>
+    Private Shared Function GetColumnTypeSQL(ByVal fld As FieldInfo) As String
+
+        If fld.FieldType Is GetType(System.String) Then
+            Return "nvarchar(255)"
+        ElseIf fld.FieldType Is GetType(System.Guid) Then
+            Return "uniqueidentifier"
+        ElseIf fld.FieldType Is GetType(SmartDate) Then
+            Return "datetime"
+        ElseIf fld.FieldType Is GetType(System.Int64) Then
+            Return "bigint"
+        ElseIf fld.FieldType Is GetType(System.Int32) Then
+            Return "int"
+        ElseIf fld.FieldType Is GetType(System.Int16) Then
+            Return "smallint"
+        ElseIf fld.FieldType Is GetType(System.Decimal) Then
+            Return "decimal(19, 4)"
+        ElseIf fld.FieldType Is GetType(System.Double) Then
+            Return "float"
+        ElseIf fld.FieldType Is GetType(System.Single) Then
+            Return "real"
+        ElseIf fld.FieldType Is GetType(System.Boolean) Then
+            Return "bit"
+        ElseIf TypeInheritsFrom(fld.FieldType, GetType([Enum])) Then
+            Return "int"
+        Else
+            Return "nvarchar(255)"
+        End If
+
+    End Function
+
+    Friend Shared Function GetValueSQL(ByVal fld As FieldInfo, ByVal obj As Object) As String
 
         Dim value As Object
         Dim strSQL As String

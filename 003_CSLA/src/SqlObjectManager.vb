@@ -13,6 +13,13 @@ Public Class SqlObjectManager
 
 #End Region
 
+    ''' <summary>
+    ''' Works on the given connection, which the caller opens and closes.
+    ''' </summary>
+    Public Sub New(ByVal Connection As SqlConnection)
+        conn = Connection
+    End Sub
+
 #Region "Object State Management"
     Public Sub AddToRepository(ByVal obj As Object)
 
@@ -25,10 +32,46 @@ Public Class SqlObjectManager
 
     End Sub
 
-    Private Function DoesObjectHaveAPrimaryKeyAttribute(ByVal obj As Object) As Boolean
+    ''' <summary>
+    ''' The fields marked DBPrimaryKey on the object's class and its base classes.
+    ''' </summary>
+    Private Shared Function GetPrimaryKeyFields(ByVal obj As Object) As ArrayList
+        Dim Fields As New ArrayList
+        Dim objType As Type = obj.GetType()
+        Do
+            For Each fld As FieldInfo In objType.GetFields(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+                If fld.IsDefined(GetType(DBPrimaryKey), False) Then Fields.Add(fld)
+            Next
+            objType = objType.BaseType
+        Loop Until objType Is GetType(Object)
+        Return Fields
     End Function
 
+    Private Function DoesObjectHaveAPrimaryKeyAttribute(ByVal obj As Object) As Boolean
+        Return GetPrimaryKeyFields(obj).Count > 0
+    End Function
+
+    ''' <summary>
+    ''' A key is set when its value is not its type's default (Nothing, 0, Guid.Empty, ...).
+    ''' </summary>
     Private Function AreAllPrimaryKeyAttributesSet(ByVal obj As Object) As Boolean
+        For Each fld As FieldInfo In GetPrimaryKeyFields(obj)
+            Dim Value As Object = fld.GetValue(obj)
+            If Value Is Nothing OrElse (fld.FieldType.IsValueType AndAlso Value.Equals(Activator.CreateInstance(fld.FieldType))) Then Return False
+        Next
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The where clause matching the object's primary key values, e.g. "ID = 7 ".
+    ''' </summary>
+    Private Shared Function GetPrimaryKeyWhereSQL(ByVal obj As Object) As String
+        Dim strWhere As String = ""
+        For Each fld As FieldInfo In GetPrimaryKeyFields(obj)
+            If strWhere <> "" Then strWhere &= " and "
+            strWhere &= CType(fld.GetCustomAttributes(GetType(DBPrimaryKey), False)(0), DBPrimaryKey).Name & " = " & SqlGenerator.GetValueSQL(fld, obj)
+        Next
+        Return strWhere
     End Function
 
     Public Sub RetrieveObject(ByVal obj As Object)
@@ -41,7 +84,7 @@ Public Class SqlObjectManager
                 Dim ds As New DataSet
                 Dim rowCount As Integer
 
-                cmd.CommandText = SqlGenerator.GetSelectSQL(obj)
+                cmd.CommandText = SqlGenerator.GetSelectSQL(obj, GetPrimaryKeyWhereSQL(obj))
                 cmd.Connection = conn
 
                 da = New SqlDataAdapter(cmd)
@@ -51,6 +94,10 @@ Public Class SqlObjectManager
                 If rowCount <= 0 Then
                     Throw New Exception("There was no row in the repository that matched the specified criteria.")
                 End If
+
+                Dim dr As New SafeDataReader(ds.Tables(0).CreateDataReader())
+                dr.Read()
+                SetClassMembers(obj, dr)
             Else
                 Throw New Exception("All primary key properties must be set before retrieving a unique row.")
             End If

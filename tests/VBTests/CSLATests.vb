@@ -257,6 +257,7 @@ Public Class CSLATests
     Assert.Equal("select ID, Name from dbo.Customers;", SqlGenerator.GetSelectSQL(C))
     Assert.Equal("update dbo.Customers set ID = 7 , Name = 'O''Neil'  where (ID = 7 );", SqlGenerator.GetUpdateSQL(C))
     Assert.Equal("delete from dbo.Customers where (ID = 7 );", SqlGenerator.GetDeleteSQL(C))
+    Assert.Equal("create table dbo.Customers (ID int not null, Name nvarchar(255) not null, primary key (ID));", SqlGenerator.GetCreateTableSQL(C))
   End Sub
 
 End Class
