@@ -73,9 +73,13 @@ namespace Observer
 				(System.Collections.ArrayList)mChannels[Channel];
 				int j;
 				// Count is reread on every pass, so a subscriber added during notification is also
-				// called.
+				// called; when the list shifts under a subscriber that unregistered, j steps back.
 				for (j = 0; j <= subs.Count - 1; j++)
-					((ISubscriber)subs[j]).ChannelNotification(Evt);
+				{
+					object sub = subs[j];
+					((ISubscriber)sub).ChannelNotification(Evt);
+					if (j >= subs.Count || subs[j] != sub) j--;
+				}
 			}
 		}
 

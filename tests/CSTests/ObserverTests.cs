@@ -14,6 +14,11 @@ namespace CSTests
             public void ChannelNotification(ChannelEvent Evt) { Received.Add(Evt); }
         }
 
+        class LeavingSubscriber : Subscriber, ISubscriber
+        {
+            void ISubscriber.ChannelNotification(ChannelEvent Evt) { ChannelNotification(Evt); EventChannels.UnregisterAll(this); }
+        }
+
         class Source : IObservable
         {
             public void Register(IObserver Observer) { }
@@ -52,6 +57,13 @@ namespace CSTests
             EventChannels.Publish(new Publisher(), "A", "x", null);
             EventChannels.Publish(new Publisher(), "B", "x", null);
             Assert.Empty(subscriber.Received);
+
+            var leaving = new LeavingSubscriber();
+            EventChannels.Register("C", leaving);
+            EventChannels.Register("C", subscriber);
+            EventChannels.Publish(new Publisher(), "C", "x", null);
+            Assert.Single(leaving.Received);
+            Assert.Single(subscriber.Received);
         }
 
         [Fact]
