@@ -33,14 +33,14 @@ Public Class QBReboot
             Dim temp() As String
             temp = GetKeyWithInfo(rk.OpenSubKey(strKey))
 
-            If temp(0) <> "" Or temp(1) <> "" Then
+            If IsNumeric(strKey) AndAlso (temp(0) <> "" Or temp(1) <> "") Then
                 element = New QBInstallationInfo
                 ' Cuts the stored path after its last backslash, so "C:\App\bin\app.exe" becomes
                 ' "C:\App\bin\".
                 element.Path = temp(0).Substring(0, temp(0).LastIndexOf("\") + 1)
                 element.ProductName = temp(1)
-                ' The subkey name is the version, so "19.0" gives 19.0; a non-numeric name makes
-                ' this conversion throw.
+                ' The subkey name is the version, so "19.0" gives 19.0; a non-numeric name is
+                ' skipped above.
                 element.ProductVersion = CType(strKey, Single)
                 al.Add(element)
             End If
@@ -82,12 +82,12 @@ Public Class QBReboot
         Return Nothing
     End Function
     Public Shared Sub RunFix()
-        Dim maxVersion As Integer
+        Dim maxVersion As Single
         Dim toFix As QBInstallationInfo
         For Each element As QBInstallationInfo In QBGetCurrentInstallations()
-            ' The maximum is kept as an Integer, so versions 18.0 then 19.0 leave toFix at 19.0.
+            ' The highest version wins, so versions 19.5 then 19.8 leave toFix at 19.8.
             If maxVersion < element.ProductVersion Then
-                maxVersion = CInt(element.ProductVersion)
+                maxVersion = element.ProductVersion
                 toFix = element
             End If
         Next
@@ -100,6 +100,7 @@ Public Class QBReboot
             p.Start()
             ' Blocks the caller until the script exits.
             p.WaitForExit()
+            p.Dispose()
         End If
     End Sub
 #End Region
