@@ -115,8 +115,9 @@ Public Class AppSettingsManager
    End Function    ' GetValue
 
    ''' <summary>
-   ''' Splits the stored value on raw commas and converts each piece to aType; for example "5,10,20"
-   ''' with Integer gives three boxed Integers 5, 10 and 20, and a missing key gives Nothing.
+   ''' Splits the stored value on raw commas, turns markers back into commas and converts each piece
+   ''' to aType; for example "5,10,20" with Integer gives three boxed Integers 5, 10 and 20, and a
+   ''' missing key gives Nothing.
    ''' </summary>
    Public Function GetValues(ByVal aKey As String, ByVal aType As System.Type) As Object()
       Dim tStrArray() As String
@@ -126,7 +127,7 @@ Public Class AppSettingsManager
          Dim i As Integer
          Try
             For i = 0 To tStrArray.Length - 1
-		         tObjects(i) = Convert.ChangeType(tStrArray(i), aType)
+		         tObjects(i) = Convert.ChangeType(_decodeCommas(tStrArray(i)), aType)
 	      	Next
             Return tObjects
          Catch ex As Exception
@@ -168,7 +169,7 @@ Public Class AppSettingsManager
          If values Is Nothing Then
             Return False
          Else
-            Return Array.IndexOf(values, sValue.Trim) >= 0
+            Return Array.IndexOf(values, _encodeCommas(sValue.Trim)) >= 0
          End If
       End Get
    End Property
@@ -191,14 +192,14 @@ Public Class AppSettingsManager
          Dim values As String() = _GetValues(aKey)
             ' An exact match among the stored pieces means the value is already present, so the
             ' call returns without changing the document or the flag.
-            Dim index As Integer = Array.IndexOf(values, s.Trim)
+            Dim index As Integer = Array.IndexOf(values, _encodeCommas(s.Trim))
             If index >= 0 Then
                ' ALREADY an element with value s. Do NOT add a "dup."
                Return
             End If
             ' The new piece goes after the existing raw value; for example stored "a,b" plus "c"
-            ' becomes "a,b,c".
-            e.SetAttribute("value", Me.GetValue(aKey) & "," & _encodeCommas(s.Trim))
+            ' becomes "a,b,c", and an empty stored value plus "c" becomes "c".
+            e.SetAttribute("value", If(Me.GetValue(aKey) = "", "", Me.GetValue(aKey) & ",") & _encodeCommas(s.Trim))
             dirty = True
       Else
          ' Key does not exist; Create it.
@@ -242,7 +243,7 @@ Public Class AppSettingsManager
          Throw ex
       End Try
       Dim index As Integer
-      index = Array.IndexOf(values, sOldValue.Trim)
+      index = Array.IndexOf(values, _encodeCommas(sOldValue.Trim))
       If index >= 0 Then
          values(index) = sNewValue.Trim
          ' The whole list is encoded and joined again; pieces that are already encoded hold no raw
@@ -284,7 +285,7 @@ Public Class AppSettingsManager
             Catch ex As Exception
                Throw ex
             End Try
-            index = Array.IndexOf(values, s.Trim)
+            index = Array.IndexOf(values, _encodeCommas(s.Trim))
             If index >= 0 Then
                ' Value found;
                Dim newArray(values.Length - 2) As String

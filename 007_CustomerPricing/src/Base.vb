@@ -108,12 +108,18 @@ Public Class LookupLists
     End Function
 
     ''' <summary>
-    ''' Only the product cache is touched, and because ProductList is called with False, a list
-    ''' already cached is kept and only a missing one is loaded. The other seven caches stay as
-    ''' they are.
+    ''' Reloads the product list at once and drops the other seven caches, so each of them is
+    ''' loaded afresh on its next use.
     ''' </summary>
     Public Shared Sub Refresh()
-        mProductList = LookupLists.ProductList(False)
+        mProductList = LookupLists.ProductList(True)
+        mShipMethodList = Nothing
+        mTemplateList = Nothing
+        mCustomerList = Nothing
+        mTermsList = Nothing
+        mSalesRepList = Nothing
+        mDepositToAccountList = Nothing
+        mPaymentMethodList = Nothing
     End Sub
 
 End Class

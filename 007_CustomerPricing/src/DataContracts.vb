@@ -66,8 +66,8 @@ Imports QBFC4Lib
     Friend mLastPurchased As CSLA.SmartDate = New CSLA.SmartDate
     Public ReadOnly Property LastPurchased() As Date
         Get
-            ' Converts the SmartDate's database form back to a Date.
-            Return CDate(mLastPurchased.DBValue)
+            ' An empty date reads as Date.MinValue.
+            Return mLastPurchased.Date
         End Get
     End Property
 

@@ -72,10 +72,10 @@ Public Class Invoice
             Dim invitem As InvoiceItem
             For Each invitem In mLineItems
                 ' Subtotal lines are skipped because their Amount repeats the lines above
-                ' them, and counting them would double the sum; Payment and Discount lines are
-                ' also left out, so a 2 x 10 product line, a subtotal of 20 and a discount of
-                ' -5 give a Total of 20.
-                If invitem.ItemType <> Structures.ProductType.Subtotal AndAlso invitem.ItemType <> Structures.ProductType.Payment AndAlso invitem.ItemType <> Structures.ProductType.Discount Then
+                ' them, and counting them would double the sum; Payment and Discount lines
+                ' count, as Update sends them, so a 2 x 10 product line, a subtotal of 20 and a
+                ' discount of -5 give a Total of 15.
+                If invitem.ItemType <> Structures.ProductType.Subtotal Then
                     dTotal += invitem.Total
                 End If
             Next
@@ -531,6 +531,7 @@ Public Class Invoice
             InvoiceAddRq.BillAddress.Addr1.SetValue(BAddress1)
             InvoiceAddRq.BillAddress.Addr2.SetValue(BAddress2)
             InvoiceAddRq.BillAddress.Addr3.SetValue(BAddress3)
+            If BAddress4 <> "" Then InvoiceAddRq.BillAddress.Addr4.SetValue(BAddress4)
             InvoiceAddRq.BillAddress.City.SetValue(BCity)
             InvoiceAddRq.BillAddress.State.SetValue(BState)
             InvoiceAddRq.BillAddress.PostalCode.SetValue(BPostalCode)
@@ -539,6 +540,7 @@ Public Class Invoice
             InvoiceAddRq.ShipAddress.Addr1.SetValue(SAddress1)
             InvoiceAddRq.ShipAddress.Addr2.SetValue(SAddress2)
             InvoiceAddRq.ShipAddress.Addr3.SetValue(SAddress3)
+            If SAddress4 <> "" Then InvoiceAddRq.ShipAddress.Addr4.SetValue(SAddress4)
             InvoiceAddRq.ShipAddress.City.SetValue(SCity)
             InvoiceAddRq.ShipAddress.State.SetValue(SState)
             InvoiceAddRq.ShipAddress.PostalCode.SetValue(SPostalCode)
@@ -726,7 +728,7 @@ exit_if1:
 
     ''' <summary>
     ''' Keeps each Subtotal line's Amount equal to the sum of line Totals since the previous
-    ''' Subtotal or the start of the list; Payment and Discount lines count here, unlike in
+    ''' Subtotal or the start of the list; Payment and Discount lines count here, as in
     ''' Total. Passing Nothing rebuilds every subtotal, passing a subtotal recomputes only that
     ''' one, and passing any other line updates only the first subtotal after it.
     ''' </summary>

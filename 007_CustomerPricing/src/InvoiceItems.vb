@@ -30,9 +30,10 @@ Public Class InvoiceItems
 
     Protected Overrides Function OnAddNew() As Object
         Dim Item As InvoiceItem
-        ' Count is read before DoAdd, so the new item is given its zero-based position. With three
-        ' items already present, it receives 3.
-        Item = InvoiceItem.NewInvoiceItem(Count)
+        ' Live and removed items are counted before DoAdd, so with three items present and none
+        ' removed the new item receives 3, and one added after a removal never repeats a number
+        ' still in use.
+        Item = InvoiceItem.NewInvoiceItem(Count + deletedList.Count)
         DoAdd(Item)
         Return Item
     End Function

@@ -45,28 +45,28 @@ Public Module QBUtil
         Dim idx As Byte
         Dim MaxVersion As Double
         For idx = LBound(Versions) To UBound(Versions)
-            If Convert.ToDouble(Versions(idx)) > MaxVersion Then
-                MaxVersion = Convert.ToDouble(Versions(idx))
+            If Convert.ToDouble(Versions(idx), Globalization.CultureInfo.InvariantCulture) > MaxVersion Then
+                MaxVersion = Convert.ToDouble(Versions(idx), Globalization.CultureInfo.InvariantCulture)
             End If
         Next
         Return MaxVersion
     End Function
 
     ''' <summary>
-    ''' Whole numbers print without a decimal point, so a one-character string such as "5"
-    ''' becomes "5.0" before splitting. A value of 4.1 gives "4" here and "1" from
+    ''' Whole numbers print without a decimal point, so a string without one, such as "5" or
+    ''' "10", gets ".0" before splitting. A value of 4.1 gives "4" here and "1" from
     ''' GetMinorVersion.
     ''' </summary>
     Public Function GetMajorVersion(ByVal Version As Double) As String
-        Dim s As String = Version.ToString
-        If s.Length = 1 Then s &= ".0"
+        Dim s As String = Version.ToString(Globalization.CultureInfo.InvariantCulture)
+        If s.IndexOf(".") < 0 Then s &= ".0"
         Dim Parts() As String = s.Split(".")
         Return Parts(0)
     End Function
 
     Public Function GetMinorVersion(ByVal Version As Double) As String
-        Dim s As String = Version.ToString
-        If s.Length = 1 Then s &= ".0"
+        Dim s As String = Version.ToString(Globalization.CultureInfo.InvariantCulture)
+        If s.IndexOf(".") < 0 Then s &= ".0"
         Dim Parts() As String = s.Split(".")
         Return Parts(1)
     End Function

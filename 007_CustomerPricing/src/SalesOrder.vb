@@ -17,9 +17,9 @@ Public Class SalesReceipt
 
 #Region " Business Methods "
     ''' <summary>
-    ''' Adds the Total of every line except subtotal, payment and discount lines, so subtotal
-    ''' amounts are not counted twice. Example: lines of 10 and 5, a subtotal of 15 and a discount
-    ''' of -2 give 15, because the subtotal and the discount are both skipped.
+    ''' Adds the Total of every line except subtotal lines, so subtotal amounts are not counted
+    ''' twice. Example: lines of 10 and 5, a subtotal of 15 and a discount of -2 give 13, because
+    ''' only the subtotal is skipped.
     ''' </summary>
     Public ReadOnly Property Total() As Double
         Get
@@ -27,10 +27,7 @@ Public Class SalesReceipt
             Dim LineItem As SalesReceiptItem
             For Each LineItem In mLineItems
                 If LineItem.ItemType <> Structures.ProductType.Subtotal Then
-                    If LineItem.ItemType <> Structures.ProductType.Payment _
-                    AndAlso LineItem.ItemType <> Structures.ProductType.Discount Then
-                        ReceiptTotal += LineItem.Total
-                    End If
+                    ReceiptTotal += LineItem.Total
                 End If
             Next
             Return ReceiptTotal
@@ -539,12 +536,13 @@ Public Class SalesReceipt
             CType(mTxnDate.ToString, Date))
             ' Optional references are set only when they are not empty, which leaves those
             ' elements out of the request; the address fields below are always set, even when
-            ' empty.
+            ' empty, except the fourth lines, which are sent only when filled.
             If mRefNumber <> "" Then _
                 salesReceiptAdd.RefNumber.SetValue(mRefNumber)
             salesReceiptAdd.BillAddress.Addr1.SetValue(BAddress1)
             salesReceiptAdd.BillAddress.Addr2.SetValue(BAddress2)
             salesReceiptAdd.BillAddress.Addr3.SetValue(BAddress3)
+            If BAddress4 <> "" Then salesReceiptAdd.BillAddress.Addr4.SetValue(BAddress4)
             salesReceiptAdd.BillAddress.City.SetValue(BCity)
             salesReceiptAdd.BillAddress.State.SetValue(BState)
             salesReceiptAdd.BillAddress.PostalCode.SetValue(BPostalCode)
@@ -552,6 +550,7 @@ Public Class SalesReceipt
             salesReceiptAdd.ShipAddress.Addr1.SetValue(SAddress1)
             salesReceiptAdd.ShipAddress.Addr2.SetValue(SAddress2)
             salesReceiptAdd.ShipAddress.Addr3.SetValue(SAddress3)
+            If SAddress4 <> "" Then salesReceiptAdd.ShipAddress.Addr4.SetValue(SAddress4)
             salesReceiptAdd.ShipAddress.City.SetValue(SCity)
             salesReceiptAdd.ShipAddress.State.SetValue(SState)
             salesReceiptAdd.ShipAddress.PostalCode.SetValue(SPostalCode)
@@ -821,12 +820,12 @@ Public Class SalesOrderItems
         List.Add(SalesOrderItem)
     End Sub
     ''' <summary>
-    ''' Passes the current Count, which is the new row's position at the moment it is added, so the
-    ''' first row gets 0 and the next gets 1.
+    ''' Passes the number of rows added so far, live or removed, so the first row gets 0, the next
+    ''' gets 1, and a row added after a removal never repeats a number still in use.
     ''' </summary>
     Protected Overrides Function OnAddNew() As Object
         Dim SalesOrderItem As SalesOrderItem = _
-            SalesOrderItem.NewSalesOrderItem(Count)
+            SalesOrderItem.NewSalesOrderItem(Count + deletedList.Count)
         DoAdd(SalesOrderItem)
         Return SalesOrderItem
     End Function
@@ -938,13 +937,13 @@ Public Class SalesOrder
 #Region " Business Methods "
 
     ''' <summary>
-    ''' Sum of the line Totals, leaving out subtotal, payment and discount lines as Invoice does.
+    ''' Sum of the line Totals, leaving out subtotal lines as Invoice does.
     ''' </summary>
     Public ReadOnly Property Total() As Double
         Get
             Dim dTotal As Double
             For Each item As SalesOrderItem In mLineItems
-                If item.ItemType <> Structures.ProductType.Subtotal AndAlso item.ItemType <> Structures.ProductType.Payment AndAlso item.ItemType <> Structures.ProductType.Discount Then
+                If item.ItemType <> Structures.ProductType.Subtotal Then
                     dTotal += item.Total
                 End If
             Next

@@ -18,11 +18,12 @@
         List.Add(SalesReceiptItem)
     End Sub
     ''' <summary>
-    ''' Called when a bound grid adds a row; the new item's order number is the count before adding,
-    ''' so with two lines present the new one gets order 2.
+    ''' Called when a bound grid adds a row; the new item's order number is the count of live and
+    ''' removed lines before adding, so with two lines present and none removed the new one gets
+    ''' order 2, and a line added after a removal never repeats a number still in use.
     ''' </summary>
     Protected Overrides Function OnAddNew() As Object
-        Dim i As SalesReceiptItem = SalesReceiptItem.NewSalesReceiptItem(Count)
+        Dim i As SalesReceiptItem = SalesReceiptItem.NewSalesReceiptItem(Count + deletedList.Count)
         DoAdd(i)
         Return i
     End Function

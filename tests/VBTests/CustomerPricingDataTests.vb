@@ -73,8 +73,28 @@ Public Class CustomerPricingDataTests
         Assert.Equal(1, c.Products.Count)
         Assert.Equal(hammer.ID, c.Products("I").ID)
         Assert.Equal(8.0, c.Products("I").Price)
+        Assert.Equal(Date.MinValue, c.Products("I").LastPurchased)
         Assert.Equal(1, c.Addresses.Count)
         Assert.Equal(a2.ID & "|Yard 2|Bend|01234", String.Join("|", c.Addresses(0).ID, c.Addresses(0).Address1, c.Addresses(0).City, c.Addresses(0).PostalCode))
+    End Sub
+
+    <Fact>
+    Public Sub ListSettingKeepsValuesHoldingCommas()
+        Dim asm As AppSettingsManager = AppSettingsManager.GetManager()
+        Try
+            asm.AddValue("Test:List", "a")
+            asm.RemoveValue("Test:List", "a")
+            asm.AddValue("Test:List", "x,y")
+            asm.AddValue("Test:List", "x,y")
+            asm.AddValue("Test:List", "z")
+            Assert.Equal(New Object() {"x,y", "z"}, asm.GetValues("Test:List", GetType(String)))
+            Assert.True(asm.ValueExists("Test:List", "x,y"))
+            asm.Replace("Test:List", "x,y", "v,w")
+            asm.RemoveValue("Test:List", "v,w")
+            Assert.Equal("z", asm.GetValue("Test:List"))
+        Finally
+            asm.AbandonChanges()
+        End Try
     End Sub
 
 End Class

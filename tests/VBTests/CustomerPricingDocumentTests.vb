@@ -53,10 +53,23 @@ Public Class CustomerPricingDocumentTests
 
         Dim added As XElement = XDocument.Load(file).Root.Elements(kind).Single(Function(e) e.@TxnDate = "2030-05-06")
         Assert.Equal("C1 Acme Ltd Bend", added.<CustomerRef>.@ListID & " " & added.<BillAddress>.@Addr1 & " " & added.<ShipAddress>.@City)
+        ' A sales order keeps three address lines.
+        If kind <> "SalesOrder" Then Assert.Equal("Floor 2 Gate 5", added.<BillAddress>.@Addr4 & " " & added.<ShipAddress>.@Addr4)
         Assert.Equal("I 2 18,T  ,O 1 3", String.Join(",", added.<Line>.Select(Function(l) l.<ItemRef>.@ListID & " " & l.@Quantity & " " & l.@Amount)))
         c = Customer.GetCustomer("C1")
         Assert.Equal(#5/6/2030#, c.Products("I").LastPurchased)
         Assert.Equal(1, c.Products.Count)
+    End Sub
+
+    <Theory, InlineData("Invoice"), InlineData("SalesOrder"), InlineData("SalesReceipt")>
+    Public Sub LineAddedAfterARemovalIsADistinctLine(ByVal kind As String)
+        TestCompany.Open()
+        Dim doc As Object = NewDocument(CustomerWithHammerAt9(), kind)
+        Dim first As Object = AddLine(doc, "N")
+        Dim kept As Object = AddLine(doc, "I")
+        doc.LineItems.Remove(first)
+        doc.LineItems.Remove(AddLine(doc, "I"))
+        Assert.Same(kept, doc.LineItems(0))
     End Sub
 
     <Theory>

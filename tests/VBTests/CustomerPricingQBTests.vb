@@ -1,5 +1,6 @@
 Imports System.Collections.Generic
 Imports System.Linq
+Imports System.Xml.Linq
 Imports CustomerPricing
 Imports Xunit
 
@@ -23,10 +24,23 @@ Public Class CustomerPricingQBTests
     End Sub
 
     <Fact>
+    Public Sub RefreshReloadsTheProductList()
+        Dim file As String = TestCompany.Open()
+        LookupLists.ProductList(True)
+        Dim company As XDocument = XDocument.Load(file)
+        company.Root.Add(<ItemService ListID="S2" Name="Setup" SalesDesc="Setup" SalesPrice="40"/>)
+        company.Save(file)
+        QBUtil.EndSessionCloseConnection()
+        LookupLists.Refresh()
+        Assert.Equal(40.0, LookupLists.ProductList()("S2").Price)
+    End Sub
+
+    <Fact>
     Public Sub SessionReportsHighestVersionAndSavesCompanyFileLocation()
         Dim file As String = TestCompany.Open("1.0 3.0 2.1")
         QBUtil.OpenConnectionBeginSession(2, 1)
         Assert.Equal(3.0, QBUtil.VersionSupported())
+        Assert.Equal("10 0", QBUtil.GetMajorVersion(10.0) & " " & QBUtil.GetMinorVersion(10.0))
         Assert.Equal(file, QBUtil.GetQBFileLocation())
     End Sub
 

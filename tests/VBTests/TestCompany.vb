@@ -23,8 +23,8 @@ Friend Module TestCompany
         Dim company As XElement =
             <Company QBXMLVersions=<%= versions %>>
                 <Customer ListID="C1" Name="Acme">
-                    <BillAddress Addr1="Acme Ltd" Addr2="1 Main St" City="Salem" PostalCode="01234"/>
-                    <ShipAddress Addr1="Dock 3" City="Bend" Country="USA"/>
+                    <BillAddress Addr1="Acme Ltd" Addr2="1 Main St" Addr4="Floor 2" City="Salem" PostalCode="01234"/>
+                    <ShipAddress Addr1="Dock 3" Addr4="Gate 5" City="Bend" Country="USA"/>
                 </Customer>
                 <Customer ListID="C9" Name="Gone" IsActive="false"/>
                 <ItemNonInventory ListID="N" Name="Gloves" Desc="Work gloves" Price="4.5"/>
