@@ -81,8 +81,10 @@ Public Class DataUtil
             ' Tables are matched by name. A template column missing from a matching table is
             ' appended with the template column's attributes, size, scale, precision and type;
             ' existing columns are never altered or removed. Template tables with no match are
-            ' only noted in NewTbls and built later.
+            ' only noted in NewTbls and built later. Views, which the catalog lists among its
+            ' tables too, are left to the view step below.
             For Each Tbl In SrcCatalog.Tables
+                If Tbl.Type = "VIEW" Then Continue For
                 NewTableFound = False
                 For Each TmpTbl In DstCatalog.Tables
                     If TmpTbl.Name = Tbl.Name Then
@@ -193,16 +195,18 @@ Public Class DataUtil
                     Dim newKey As ADOX.Key
                     Dim colName As String
 
-                    ' Keys are copied by name, type and the names of their columns, in
-                    ' template order.
+                    ' Keys are copied by name, type, related table and the names of their columns
+                    ' with their related columns, in template order.
                     For Each Key In SrcTbl.Keys
                         newKey = New ADOX.Key
                         newKey.Name = Key.Name
                         newKey.Type = Key.Type
+                        newKey.RelatedTable = Key.RelatedTable
 
                         For Each DstColumn As ADOX.Column In Key.Columns
                             colName = DstColumn.Name
                             newKey.Columns.Append(colName)
+                            newKey.Columns(colName).RelatedColumn = DstColumn.RelatedColumn
                         Next
 
 

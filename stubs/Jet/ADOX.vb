@@ -141,13 +141,14 @@ Namespace Global.ADOX
 
         Friend Sub New(ByVal catalog As Catalog)
             mCatalog = catalog
-            For Each r As Object() In catalog.Query("SELECT name FROM sqlite_master WHERE type = 'table' AND name NOT LIKE 'sqlite\_%' ESCAPE '\' AND name <> '_Procedures'")
-                mItems.Add(New Table With {.Name = CStr(r(0)), .Catalog = catalog})
+            ' As in Jet, views are listed too, with the Type "VIEW".
+            For Each r As Object() In catalog.Query("SELECT name, UPPER(type) FROM sqlite_master WHERE type IN ('table', 'view') AND name NOT LIKE 'sqlite\_%' ESCAPE '\' AND name <> '_Procedures'")
+                mItems.Add(New Table With {.Name = CStr(r(0)), .Type = CStr(r(1)), .Catalog = catalog})
             Next
         End Sub
 
         ''' <summary>
-        ''' Creates the table with its columns and keys.
+        ''' Creates the table with its columns and keys; as in Jet, a foreign key needs its related table.
         ''' </summary>
         Public Sub Append(ByVal Item As Object)
             Dim t As Table = CType(Item, Table)
@@ -162,6 +163,15 @@ Namespace Global.ADOX
                 Next
                 ' An AutoIncrement column is already declared the primary key.
                 If k.Type = KeyTypeEnum.adKeyPrimary AndAlso names.Count = 1 AndAlso t.Columns(k.Columns(0).Name).AutoIncrement Then Continue For
+                If k.Type = KeyTypeEnum.adKeyForeign Then
+                    If k.RelatedTable = "" Then Throw New ArgumentException("The foreign key " & k.Name & " names no related table.")
+                    Dim related As New List(Of String)
+                    For Each c As Column In k.Columns
+                        related.Add(Catalog.Quote(c.RelatedColumn))
+                    Next
+                    parts.Add("CONSTRAINT " & Catalog.Quote(k.Name) & " FOREIGN KEY (" & String.Join(", ", names) & ") REFERENCES " & Catalog.Quote(k.RelatedTable) & " (" & String.Join(", ", related) & ")")
+                    Continue For
+                End If
                 parts.Add("CONSTRAINT " & Catalog.Quote(k.Name) & If(k.Type = KeyTypeEnum.adKeyUnique, " UNIQUE (", " PRIMARY KEY (") & String.Join(", ", names) & ")")
             Next
             mCatalog.Execute("CREATE TABLE " & Catalog.Quote(t.Name) & " (" & String.Join(", ", parts) & ")")
@@ -174,6 +184,7 @@ Namespace Global.ADOX
         Inherits NamedItem
 
         Friend Catalog As Catalog
+        Public Property Type() As String = "TABLE"
         Private mColumns As Columns
         Private mKeys As Keys
 
@@ -192,7 +203,7 @@ Namespace Global.ADOX
         End Property
 
         ''' <summary>
-        ''' Reads the columns, the primary key and the unique indexes of a table in the file.
+        ''' Reads the columns, the primary key, the unique indexes and the foreign keys of a table in the file.
         ''' </summary>
         Private Sub Load()
             mColumns = New Columns(Me)
@@ -220,6 +231,13 @@ Namespace Global.ADOX
                     k.Columns.Append(CStr(i(2)))
                 Next
                 mKeys.Add(k)
+            Next
+            ' foreign_key_list: id, seq, table, from, to, ...
+            For Each r As Object() In Catalog.Query("PRAGMA foreign_key_list(" & q & ")")
+                If CLng(r(1)) = 0 Then mKeys.Add(New Key With {.Name = Name & "_FK" & CStr(r(0)), .Type = KeyTypeEnum.adKeyForeign, .RelatedTable = CStr(r(2))})
+                Dim k As Key = mKeys(Name & "_FK" & CStr(r(0)))
+                k.Columns.Append(CStr(r(3)))
+                k.Columns(CStr(r(3))).RelatedColumn = Convert.ToString(r(4))
             Next
         End Sub
     End Class
@@ -260,6 +278,7 @@ Namespace Global.ADOX
         Public Property Precision() As Integer
         Public Property Type() As DataTypeEnum = DataTypeEnum.adVarWChar
         Public Property ParentCatalog() As Catalog
+        Public Property RelatedColumn() As String = ""
         Public ReadOnly Property Properties() As New Properties
 
         Friend ReadOnly Property AutoIncrement() As Boolean
@@ -352,6 +371,7 @@ Namespace Global.ADOX
         Inherits NamedItem
 
         Public Property Type() As KeyTypeEnum = KeyTypeEnum.adKeyPrimary
+        Public Property RelatedTable() As String = ""
         Public ReadOnly Property Columns() As New Columns(Nothing)
     End Class
 

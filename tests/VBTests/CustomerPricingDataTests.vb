@@ -48,6 +48,24 @@ Public Class CustomerPricingDataTests
     End Sub
 
     <Fact>
+    Public Sub TemplateViewAndTableWithForeignKeyReachOlderDataFile()
+        Dim template As String = DataUtil.GetDllLocation() & "Data.Mdb"
+        Dim dataFile As String = Path.ChangeExtension(TestCompany.Open(), ".mdb")
+        Sql(dataFile, "CREATE TABLE TableVersion (Version TEXT(50) NOT NULL); INSERT INTO TableVersion VALUES ('0.9');")
+        Sql(template, "CREATE TABLE PriceNotes (ID INTEGER PRIMARY KEY AUTOINCREMENT, ProductRef INTEGER REFERENCES CustomerProducts (ID));" &
+            "CREATE VIEW PriceView AS SELECT ProductID FROM CustomerProducts;")
+        Try
+            QBUtil.OpenConnectionBeginSession(2, 1)
+            Assert.Equal("1.0", DataUtil.GetDatabaseVersion())
+        Finally
+            Sql(template, "DROP VIEW PriceView; DROP TABLE PriceNotes;")
+        End Try
+        Assert.Equal("1.0", Sql(dataFile, "SELECT Version FROM TableVersion"))
+        Assert.Equal("view", Sql(dataFile, "SELECT type FROM sqlite_master WHERE name = 'PriceView'"))
+        Assert.Equal("CustomerProducts ID", Sql(dataFile, "SELECT ""table"" || ' ' || ""to"" FROM pragma_foreign_key_list('PriceNotes')"))
+    End Sub
+
+    <Fact>
     Public Sub PriceListAndAddressesAreAddedChangedAndDeleted()
         TestCompany.Open()
         Dim c As Customer = Customer.GetCustomer("C1")
