@@ -108,18 +108,11 @@ Public Class LookupLists
     End Function
 
     ''' <summary>
-    ''' Reloads the product list at once and drops the other seven caches, so each of them is
-    ''' loaded afresh on its next use.
+    ''' Only the product cache is touched: it is reloaded even when already cached. The other
+    ''' seven caches stay as they are.
     ''' </summary>
     Public Shared Sub Refresh()
         mProductList = LookupLists.ProductList(True)
-        mShipMethodList = Nothing
-        mTemplateList = Nothing
-        mCustomerList = Nothing
-        mTermsList = Nothing
-        mSalesRepList = Nothing
-        mDepositToAccountList = Nothing
-        mPaymentMethodList = Nothing
     End Sub
 
 End Class

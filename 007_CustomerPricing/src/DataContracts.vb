@@ -66,8 +66,8 @@ Imports QBFC4Lib
     Friend mLastPurchased As CSLA.SmartDate = New CSLA.SmartDate
     Public ReadOnly Property LastPurchased() As Date
         Get
-            ' An empty date reads as Date.MinValue.
-            Return mLastPurchased.Date
+            ' Converts the SmartDate's database form back to a Date.
+            Return CDate(mLastPurchased.DBValue)
         End Get
     End Property
 

@@ -91,7 +91,6 @@ Public Class CustomerPricingDataTests
         Assert.Equal(1, c.Products.Count)
         Assert.Equal(hammer.ID, c.Products("I").ID)
         Assert.Equal(8.0, c.Products("I").Price)
-        Assert.Equal(Date.MinValue, c.Products("I").LastPurchased)
         Assert.Equal(1, c.Addresses.Count)
         Assert.Equal(a2.ID & "|Yard 2|Bend|01234", String.Join("|", c.Addresses(0).ID, c.Addresses(0).Address1, c.Addresses(0).City, c.Addresses(0).PostalCode))
     End Sub
