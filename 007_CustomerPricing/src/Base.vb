@@ -108,12 +108,11 @@ Public Class LookupLists
     End Function
 
     ''' <summary>
-    ''' Only the product cache is touched, and because ProductList is called with False, a list
-    ''' already cached is kept and only a missing one is loaded. The other seven caches stay as
-    ''' they are.
+    ''' Only the product cache is touched: it is reloaded even when already cached. The other
+    ''' seven caches stay as they are.
     ''' </summary>
     Public Shared Sub Refresh()
-        mProductList = LookupLists.ProductList(False)
+        mProductList = LookupLists.ProductList(True)
     End Sub
 
 End Class
