@@ -449,11 +449,11 @@ Public Class ActiveBusinessBase
 #Region " Channel-Based Events "
 
   ''' <summary>
-  ''' These three lists are serialized with the object: server-side publications and channel
+  ''' The last two lists are serialized with the object: server-side publications and channel
   ''' requests ride back to the client in mChannelEvents and mChannelRequests and are replayed in
-  ''' Deserialized.
+  ''' Deserialized. mChannelRegistrations is not, since a new copy is registered on no channel.
   ''' </summary>
-  <NotUndoable()> _
+  <NonSerialized(), NotUndoable()> _
   Private mChannelRegistrations As New ArrayList
   <NotUndoable()> _
   Private mChannelEvents As New ArrayList

@@ -381,10 +381,10 @@ Public Class ActiveBusinessCollectionBase
 #Region " Channel-Based Events "
 
   ''' <summary>
-  ''' Serialized so server-side channel requests and events reach the client for replay in
-  ''' Deserialized.
+  ''' The last two are serialized so server-side channel requests and events reach the client for
+  ''' replay in Deserialized; the registrations are not, since a new copy is on no channel.
   ''' </summary>
-  <NotUndoable()> _
+  <NonSerialized(), NotUndoable()> _
   Private mChannelRegistrations As New ArrayList
   <NotUndoable()> _
   Private mChannelEvents As New ArrayList

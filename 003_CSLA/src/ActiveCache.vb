@@ -39,7 +39,7 @@ Public Class ActiveCache
                    AddCacheObject(Fetcher, Value)
 
                    ActiveLog.Current.Log( _
-                       "Updated " & GetInfo(Fetcher).Value.GetType.Name & _
+                       "Updated " & GetInfo(Fetcher).Value?.GetType.Name & _
                        " in cache for " & Fetcher.Method.Name, "", 0, 0)
 
                    Return Value
@@ -233,7 +233,7 @@ Public Class ActiveCache
 
                        Info.Value = InvokeFetcher(Info.Fetcher)
                        If Not Info.NotifyEvent = "" Then
-                           NotifyEvent(Info.NotifyEvent, Value)
+                           NotifyEvent(Info.NotifyEvent, Info.Value)
                        End If
 
                    End If

@@ -280,6 +280,7 @@ Public Class SqlGenerator
                 Next
                 objType = objType.BaseType
             Loop Until objType Is GetType(Object)
+            If strWHERE = "" Then Throw New Exception("Attribute <DBPrimaryKey> has not been set")
             strSQL &= strWHERE & ";"
         End If
         Return strSQL
@@ -326,6 +327,7 @@ Public Class SqlGenerator
                     Next
                     objType = objType.BaseType
                 Loop Until objType Is GetType(Object)
+                If strWhere = "" Then Throw New Exception("Attribute <DBPrimaryKey> has not been set")
             End If
             strSQL &= strWhere & ";"
             Return strSQL
@@ -436,7 +438,7 @@ Public Class SqlGenerator
         strSQL = ""
 
         If fld.FieldType Is GetType(System.String) Then
-            strSQL &= SQLFormatter.FmtString(value.ToString(), False)
+            strSQL &= SQLFormatter.FmtString(Convert.ToString(value), False)
 
         ElseIf fld.FieldType Is GetType(System.Guid) Then
             strSQL &= SQLFormatter.FmtGUID(CType(value, System.Guid), False)
@@ -469,7 +471,7 @@ Public Class SqlGenerator
             strSQL &= SQLFormatter.FmtInt32(CInt(value), False)
 
         Else
-            strSQL &= value.ToString
+            strSQL &= SQLFormatter.FmtString(Convert.ToString(value), False)
         End If
 
         Return strSQL

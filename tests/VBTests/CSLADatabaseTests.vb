@@ -86,6 +86,9 @@ Public Class CSLADatabaseTests
       Security.ActiveBusinessPrincipal.Login("ann", "wrong")
       Assert.False(Thread.CurrentPrincipal.Identity.IsAuthenticated)
       Assert.False(Thread.CurrentPrincipal.IsInRole("Clerk"))
+      MakeDatabase("Security", "")
+      Assert.ThrowsAny(Of Exception)(Sub() Security.ActiveBusinessPrincipal.Login("ann", "secret"))
+      Assert.False(Thread.CurrentPrincipal.IsInRole("Clerk"))
     Finally
       Thread.CurrentPrincipal = Prior
     End Try

@@ -50,6 +50,24 @@ Public Class CSLATests
   End Class
 
   ''' <summary>
+  ''' An object that counts what it hears on the channels it listens on.
+  ''' </summary>
+  <Serializable()> _
+  Public Class TestListener
+    Inherits ActiveBusinessBase
+
+    Public Heard As Integer = 0
+
+    Public Sub Listen(ByVal Channel As String)
+      RegisterToChannel(Channel)
+    End Sub
+
+    Protected Overrides Sub ChannelNotification(ByVal Evt As Observer.ChannelEvent)
+      Heard += 1
+    End Sub
+  End Class
+
+  ''' <summary>
   ''' A saved child whose name is required.
   ''' </summary>
   <Serializable()> _
@@ -105,6 +123,16 @@ Public Class CSLATests
         Return deletedList
       End Get
     End Property
+
+    Public Heard As Integer = 0
+
+    Public Sub Listen(ByVal Channel As String)
+      RegisterToChannel(Channel)
+    End Sub
+
+    Protected Overrides Sub ChannelNotification(ByVal Evt As Observer.ChannelEvent)
+      Heard += 1
+    End Sub
   End Class
 
   Private Class Watcher
@@ -124,12 +152,30 @@ Public Class CSLATests
     <DBRequired("Name")> Public Name As String = "O'Neil"
   End Class
 
+  <DBTable("Notes")> _
+  Public Class DBNote
+    <DBNullable("Text")> Public Text As String
+    <DBNullable("Mark")> Public Mark As Char = "a"c
+  End Class
+
   Private Shared mFetches As Integer = 0
 
   <CacheFetcher(ExpirationSeconds:=2)> _
   Public Shared Function FetchCount() As Object
     mFetches += 1
     Return mFetches
+  End Function
+
+  Private Shared mPrices As Integer = 0
+
+  <CacheFetcher("PricesChanged", "Prices")> _
+  Public Shared Function FetchPrices() As Object
+    mPrices += 1
+    Return mPrices
+  End Function
+
+  Public Shared Function FetchNothing() As Object
+    Return Nothing
   End Function
 
   <Fact()> _
@@ -222,6 +268,32 @@ Public Class CSLATests
     Assert.Equal(1, ActiveCache.Instance(Fetcher))
     Threading.Thread.Sleep(3100)
     Assert.Equal(2, ActiveCache.Instance(Fetcher))
+
+    Assert.Null(ActiveCache.Instance(New CacheObjectFetcher(AddressOf FetchNothing)))
+    Dim W As New Watcher
+    ActiveCache.Instance.Register(W)
+    Try
+      Assert.Equal(1, ActiveCache.Instance(New CacheObjectFetcher(AddressOf FetchPrices)))
+      Observer.EventChannels.Publish(New TestRoot, "PricesChanged", "", Nothing)
+      Assert.True(W.Events.Contains("Prices=2"))
+    Finally
+      ActiveCache.Instance.Unregister(W)
+    End Try
+  End Sub
+
+  <Fact()> _
+  Public Sub ACopyListensOnItsChannelsAgain()
+    Dim One As New TestListener
+    Dim List As New TestChildren
+    One.Listen("Copies")
+    List.Listen("Copies")
+    Dim OneCopy As TestListener = CType(One.Clone(), TestListener)
+    Dim ListCopy As TestChildren = CType(List.Clone(), TestChildren)
+    OneCopy.Listen("Copies")
+    ListCopy.Listen("Copies")
+    Observer.EventChannels.Publish(One, "Copies", "", Nothing)
+    Assert.Equal(1, OneCopy.Heard)
+    Assert.Equal(1, ListCopy.Heard)
   End Sub
 
   <Fact()> _
@@ -258,6 +330,12 @@ Public Class CSLATests
     Assert.Equal("update dbo.Customers set ID = 7 , Name = 'O''Neil'  where (ID = 7 );", SqlGenerator.GetUpdateSQL(C))
     Assert.Equal("delete from dbo.Customers where (ID = 7 );", SqlGenerator.GetDeleteSQL(C))
     Assert.Equal("create table dbo.Customers (ID int not null, Name nvarchar(255) not null, primary key (ID));", SqlGenerator.GetCreateTableSQL(C))
+
+    Dim N As New DBNote
+    Assert.Equal("insert into Notes (Text, Mark) values ('' , 'a' );", SqlGenerator.GetInsertSQL(N))
+    Assert.Equal("delete from Notes where (Text = 'x');", SqlGenerator.GetDeleteSQL(N, "Text = 'x'"))
+    Assert.Throws(Of Exception)(Function() SqlGenerator.GetUpdateSQL(N))
+    Assert.Throws(Of Exception)(Function() SqlGenerator.GetDeleteSQL(N))
   End Sub
 
 End Class
