@@ -48,6 +48,10 @@ Namespace Security
             ' Save the existing Thread Principal
             Dim PriorPrincipal As IPrincipal = Thread.CurrentPrincipal
 
+            ' Create the Business Identity object before this principal is set, so a failed
+            '  load leaves the Thread Principal as it was
+            mIdentity = ActiveBusinessIdentity.LoadIdentity(Username, Password)
+
             Thread.CurrentPrincipal = Me
             Try
                 If Not TypeOf PriorPrincipal Is ActiveBusinessPrincipal Then
@@ -58,9 +62,6 @@ Namespace Security
             Catch
 
             End Try
-
-            ' Create the Business Identity object
-            mIdentity = ActiveBusinessIdentity.LoadIdentity(Username, Password)
 
         End Sub
 
@@ -106,6 +107,10 @@ Namespace Security
             ' Save the existing Thread Principal
             Dim PriorPrincipal As IPrincipal = Thread.CurrentPrincipal
 
+            ' Create the Business Identity object before this principal is set, so a failed
+            '  load leaves the Thread Principal as it was
+            mIdentity = ActiveBusinessIdentityEx.LoadIdentityEx(Username, Password)
+
             Thread.CurrentPrincipal = Me
             Try
                 If Not TypeOf PriorPrincipal Is ActiveBusinessPrincipal Then
@@ -116,9 +121,6 @@ Namespace Security
             Catch
 
             End Try
-
-            ' Create the Business Identity object
-            mIdentity = ActiveBusinessIdentityEx.LoadIdentityEx(Username, Password)
 
         End Sub
 
