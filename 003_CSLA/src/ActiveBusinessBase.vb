@@ -55,9 +55,11 @@ Public Class ActiveBusinessBase
   ''' ActiveCache.Instance.
   ''' </summary>
   Protected Shared Function GetCacheObject(ByVal Fetcher As CacheObjectFetcher, Optional ByVal NotifyEvent As String = "") As Object
-    If Not mCacheUsages.ContainsKey(Fetcher) Then
-      mCacheUsages.Add(Fetcher, New CacheUsage(Fetcher, NotifyEvent))
-    End If
+    SyncLock mCacheUsages
+      If Not mCacheUsages.ContainsKey(Fetcher) Then
+        mCacheUsages.Add(Fetcher, New CacheUsage(Fetcher, NotifyEvent))
+      End If
+    End SyncLock
     Return ActiveCache.Instance(Fetcher)
   End Function
 

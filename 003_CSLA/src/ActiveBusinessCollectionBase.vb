@@ -49,9 +49,11 @@ Public Class ActiveBusinessCollectionBase
   ''' The first NotifyEvent given for a fetcher is kept; later calls only read the cache.
   ''' </summary>
   Protected Shared Function GetCacheObject(ByVal Fetcher As CacheObjectFetcher, Optional ByVal NotifyEvent As String = "") As Object
-    If Not mCacheUsages.ContainsKey(Fetcher) Then
-      mCacheUsages.Add(Fetcher, New CacheUsage(Fetcher, NotifyEvent))
-    End If
+    SyncLock mCacheUsages
+      If Not mCacheUsages.ContainsKey(Fetcher) Then
+        mCacheUsages.Add(Fetcher, New CacheUsage(Fetcher, NotifyEvent))
+      End If
+    End SyncLock
     Return ActiveCache.Instance(Fetcher)
   End Function
 

@@ -83,13 +83,13 @@ Public Class ActiveCache
 
                    ' Request a new object
                    ActiveLog.Current.Log( _
-                       "Fetching " & GetInfo(Fetcher).Value.GetType.Name & _
+                       "Fetching " & GetInfo(Fetcher).Value?.GetType.Name & _
                        " for " & Fetcher.Method.Name & _
                        " due to expiration", "", 0, 0)
 
                    Instance.Get(Fetcher) = InvokeFetcher(Fetcher)
                    ActiveLog.Current.Log( _
-                       "Updated " & GetInfo(Fetcher).Value.GetType.Name & _
+                       "Updated " & GetInfo(Fetcher).Value?.GetType.Name & _
                        " in cache for " & Fetcher.Method.Name, "", 0, 0)
 
                End If
@@ -191,7 +191,7 @@ Public Class ActiveCache
 
                        Fetchers.Add(Fetcher)
                        ActiveLog.Current.Log( _
-                           "Requesting " & GetInfo(Fetcher).Value.GetType.Name & _
+                           "Requesting " & GetInfo(Fetcher).Value?.GetType.Name & _
                            " for " & Fetcher.Method.Name & _
                            " due to expiration", "", 0, 0)
 
@@ -212,7 +212,7 @@ Public Class ActiveCache
 
                Instance.Get(Fetcher) = CacheObjects(Fetcher)
                ActiveLog.Current.Log( _
-                   "Updated " & CacheObjects(Fetcher).GetType.Name & _
+                   "Updated " & CacheObjects(Fetcher)?.GetType.Name & _
                    " in cache for " & Fetcher.Method.Name, "", 0, 0)
 
            Next
@@ -292,7 +292,7 @@ Public Class ActiveCache
 
            Public Function Expired() As Boolean
 
-               Return mExpirationSeconds > 1 AndAlso DateDiff(DateInterval.Second, mTimeWhenFetched, Now) > mExpirationSeconds
+               Return mExpirationSeconds > 0 AndAlso DateDiff(DateInterval.Second, mTimeWhenFetched, Now) > mExpirationSeconds
 
            End Function
 

@@ -103,8 +103,8 @@ Public Class ActiveNextCode
               ' from AB004, so AB003 is returned.
               While dr.Read And Not [Mod]
                 Code = dr.GetString(Crit.Field)
-                ' Blank values are skipped so they do not count as a gap.
-                If Code.Trim <> "" Then
+                ' Blank values and codes of another length are skipped so they do not count as a gap.
+                If Code.Trim <> "" AndAlso Code.Length = Crit.Length Then
                   If SNext <> Code Then
                     mCode = SNext
                     [Mod] = True
@@ -136,7 +136,6 @@ Public Class ActiveNextCode
           Success = True
         Catch ex As Exception
           tr.Rollback()
-          Throw ex
         End Try
         Cnt = Cnt + 1
       End While

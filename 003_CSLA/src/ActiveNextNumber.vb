@@ -98,7 +98,6 @@ Public Class ActiveNextNumber
           Success = True
         Catch ex As Exception
           tr.Rollback()
-          Throw ex
         End Try
         Cnt = Cnt + 1
       End While

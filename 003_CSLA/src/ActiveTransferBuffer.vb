@@ -66,7 +66,7 @@ Public Class ActiveTransferBuffer
 			End If
 		End Set
 	End Property
-	Private mEnabledTransfer As Boolean = mConfigEnabled
+	Private mEnabledTransfer As Boolean = mEnabled
 
 	Private Shared mCultureEnabled As Boolean = False
 	Public Shared Property CultureEnabled() As Boolean
