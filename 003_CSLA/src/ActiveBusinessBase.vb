@@ -55,9 +55,11 @@ Public Class ActiveBusinessBase
   ''' ActiveCache.Instance.
   ''' </summary>
   Protected Shared Function GetCacheObject(ByVal Fetcher As CacheObjectFetcher, Optional ByVal NotifyEvent As String = "") As Object
-    If Not mCacheUsages.ContainsKey(Fetcher) Then
-      mCacheUsages.Add(Fetcher, New CacheUsage(Fetcher, NotifyEvent))
-    End If
+    SyncLock mCacheUsages
+      If Not mCacheUsages.ContainsKey(Fetcher) Then
+        mCacheUsages.Add(Fetcher, New CacheUsage(Fetcher, NotifyEvent))
+      End If
+    End SyncLock
     Return ActiveCache.Instance(Fetcher)
   End Function
 
@@ -449,11 +451,11 @@ Public Class ActiveBusinessBase
 #Region " Channel-Based Events "
 
   ''' <summary>
-  ''' These three lists are serialized with the object: server-side publications and channel
+  ''' The last two lists are serialized with the object: server-side publications and channel
   ''' requests ride back to the client in mChannelEvents and mChannelRequests and are replayed in
-  ''' Deserialized.
+  ''' Deserialized. mChannelRegistrations is not, since a new copy is registered on no channel.
   ''' </summary>
-  <NotUndoable()> _
+  <NonSerialized(), NotUndoable()> _
   Private mChannelRegistrations As New ArrayList
   <NotUndoable()> _
   Private mChannelEvents As New ArrayList

@@ -49,9 +49,11 @@ Public Class ActiveBusinessCollectionBase
   ''' The first NotifyEvent given for a fetcher is kept; later calls only read the cache.
   ''' </summary>
   Protected Shared Function GetCacheObject(ByVal Fetcher As CacheObjectFetcher, Optional ByVal NotifyEvent As String = "") As Object
-    If Not mCacheUsages.ContainsKey(Fetcher) Then
-      mCacheUsages.Add(Fetcher, New CacheUsage(Fetcher, NotifyEvent))
-    End If
+    SyncLock mCacheUsages
+      If Not mCacheUsages.ContainsKey(Fetcher) Then
+        mCacheUsages.Add(Fetcher, New CacheUsage(Fetcher, NotifyEvent))
+      End If
+    End SyncLock
     Return ActiveCache.Instance(Fetcher)
   End Function
 
@@ -381,10 +383,10 @@ Public Class ActiveBusinessCollectionBase
 #Region " Channel-Based Events "
 
   ''' <summary>
-  ''' Serialized so server-side channel requests and events reach the client for replay in
-  ''' Deserialized.
+  ''' The last two are serialized so server-side channel requests and events reach the client for
+  ''' replay in Deserialized; the registrations are not, since a new copy is on no channel.
   ''' </summary>
-  <NotUndoable()> _
+  <NonSerialized(), NotUndoable()> _
   Private mChannelRegistrations As New ArrayList
   <NotUndoable()> _
   Private mChannelEvents As New ArrayList
