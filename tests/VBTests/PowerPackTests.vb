@@ -146,6 +146,44 @@ Public Class PowerPackTests
         End Try
     End Sub
 
+    ''' <summary>A form closed after LoadForm showed it as a dialog is shown again by the next call.</summary>
+    <Theory, InlineData(GetType(frmInvoice)), InlineData(GetType(frmSalesOrder)), InlineData(GetType(frmSalesReceipt)), InlineData(GetType(frmProductList))>
+    Public Sub LoadFormAsDialogShowsAgainAfterClose(ByVal form As Type)
+        Load()
+        Dim shown As New List(Of Form)
+        Answering(Sub(d)
+                      If Not shown.Contains(d) Then shown.Add(d)
+                      d.Close()
+                  End Sub, Sub()
+                               form.GetMethod("LoadForm").Invoke(Nothing, New Object() {True, Nothing})
+                               form.GetMethod("LoadForm").Invoke(Nothing, New Object() {True, Nothing})
+                           End Sub)
+        Assert.Equal(2, shown.Count)
+    End Sub
+
+    ''' <summary>
+    ''' A customer that cannot be loaded (QuickBooks has closed) shows its one error and binds
+    ''' nothing; clearing the combo afterwards then clears the form.
+    ''' </summary>
+    <Theory, InlineData(GetType(frmInvoice)), InlineData(GetType(frmSalesOrder)), InlineData(GetType(frmSalesReceipt))>
+    Public Sub CustomerThatCannotBeLoadedShowsOneError(ByVal form As Type)
+        Load()
+        Dim f As Form = CType(form.GetMethod("LoadForm").Invoke(Nothing, New Object() {False, Nothing}), Form)
+        Try
+            QBUtil.EndSessionCloseConnection()
+            Environment.SetEnvironmentVariable("QBFC_COMPANY_FILE", Nothing)
+            Dim shown As New List(Of Form)
+            Answering(Sub(d)
+                          If Not shown.Contains(d) Then shown.Add(d)
+                          d.Close()
+                      End Sub, Sub() Ctl(Of UltraCombo)(f, "cboCustomerList").Value = "C1")
+            Assert.Equal(1, shown.Count)
+            Ctl(Of UltraCombo)(f, "cboCustomerList").Text = ""
+        Finally
+            f.Dispose()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AutoDetectionItemsWriteTheSetting()
         Using f As New frmHidden
