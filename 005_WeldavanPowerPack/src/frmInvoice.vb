@@ -100,12 +100,13 @@ Public Class frmInvoice
         If Not Me.cboCustomerList.Value Is Nothing Then
             Try
                 SetModel(Customer.GetCustomer(CStr(Me.cboCustomerList.SelectedRow.Cells(0).Value)))
+                If mModel Is Nothing Then Return
                 mCustomer = CType(mModel, Customer)
                 mInvoice = mCustomer.NewInvoice
                 lnkShippingAddresses.Enabled = True
-                If mModel Is Nothing Then Return
             Catch ex As Exception
                 MsgBox(ex.Message)
+                Return
             End Try
             BeginEdit()
             DataBind()
@@ -280,7 +281,7 @@ Public Class frmInvoice
     ''' <summary>
     ''' Creates and shows the form when none exists or the last one was disposed; otherwise it
     ''' brings the existing one forward. With IsDialog, ShowDialog blocks, so the form is returned
-    ''' only after it has closed.
+    ''' only after it has closed, and disposed, so the next call makes a new one.
     ''' </summary>
     Public Shared Function LoadForm(Optional ByVal IsDialog As Boolean = False, _
                       Optional ByVal Owner As System.Windows.Forms.IWin32Window = Nothing) As frmInvoice
@@ -288,6 +289,7 @@ Public Class frmInvoice
             mForm = New frmInvoice
             If IsDialog = True Then
                 mForm.ShowDialog(Owner)
+                mForm.Dispose()
             Else
                 mForm.Show()
             End If

@@ -204,13 +204,14 @@ Public Class frmProductList
     ''' <summary>
     ''' Keeps a single instance: an open form is only activated, and a new one is made only when
     ''' none exists or the last was disposed. With IsDialog True the call returns only after the
-    ''' dialog closes.
+    ''' dialog closes, and the closed dialog is disposed.
     ''' </summary>
     Public Shared Function LoadForm(Optional ByVal IsDialog As Boolean = False, Optional ByVal Owner As System.Windows.Forms.IWin32Window = Nothing) As frmProductList
         If mForm Is Nothing OrElse mForm.IsDisposed Then
             mForm = New frmProductList
             If IsDialog Then
                 mForm.ShowDialog(Owner)
+                mForm.Dispose()
             Else
                 mForm.Show()
             End If

@@ -127,6 +127,9 @@ Public Class frmSalesOrder
             Try
                 SetModel(CustomerPricing.Customer.GetCustomer(CStr(cboCustomerList.SelectedRow.Cells(0).Value)))
 
+                'That's all for now.  Leave if there's no customer.
+                If mModel Is Nothing Then Exit Sub
+
                 'Cast the model into a Customer object
                 mCustomer = mModel
 
@@ -134,11 +137,9 @@ Public Class frmSalesOrder
                 mSalesOrder = mCustomer.NewSalesOrder
                 Me.lnkShippingAddresses.Enabled = True
 
-                'That's all for now.  Leave if there's no customer.
-                If mModel Is Nothing Then Exit Sub
-
             Catch ex As Exception
                 MsgBox(ex.Message)
+                Exit Sub
             End Try
 
             'Enter an edit session
@@ -399,7 +400,8 @@ Public Class frmSalesOrder
 
     ''' <summary>
     ''' Creates and shows a new form only when none exists or the old one has been disposed. With
-    ''' IsDialog set, ShowDialog blocks until the form closes. Otherwise the existing window is just
+    ''' IsDialog set, ShowDialog blocks until the form closes, and the closed form is disposed.
+    ''' Otherwise the existing window is just
     ''' activated, and IsDialog and Owner are ignored.
     ''' </summary>
     Public Shared Function LoadForm(Optional ByVal IsDialog As Boolean = False, Optional ByVal Owner As IWin32Window = Nothing) As frmSalesOrder
@@ -411,6 +413,7 @@ Public Class frmSalesOrder
             'Display it
             If IsDialog Then
                 mForm.ShowDialog(Owner)
+                mForm.Dispose()
             Else
                 mForm.Show()
             End If

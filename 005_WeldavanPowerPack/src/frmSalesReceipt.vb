@@ -205,14 +205,15 @@ Public Class frmSalesReceipt
         Try
             ' SetModel stores the customer as mModel, which the next line casts back to Customer.
             SetModel(Customer.GetCustomer(CType(cboCustomerList.SelectedRow.Cells(0).Value, String)))
+            If mModel Is Nothing Then Exit Sub
             mCustomer = CType(mModel, Customer)
             ' Each customer change replaces the receipt, so unsaved lines from the previous
             ' customer are dropped.
             mSalesReceipt = mCustomer.NewSalesReceipt
             lnkShippingAddresses.Enabled = True
-            If mModel Is Nothing Then Exit Sub
         Catch ex As Exception
             MsgBox(ex.Message)
+            Exit Sub
         End Try
         BeginEdit()
         DataBind()
@@ -228,7 +229,7 @@ Public Class frmSalesReceipt
     ''' stay disabled until a customer is picked again.
     ''' </summary>
     Protected Overrides Sub ResetControls()
-        mBinderManager.Dispose()
+        If Not mBinderManager Is Nothing Then mBinderManager.Dispose()
         mSalesReceipt = Nothing
         mCustomer = Nothing
         mModel = Nothing
@@ -289,13 +290,14 @@ Public Class frmSalesReceipt
     ''' <summary>
     ''' Only one instance exists at a time: a live form is activated, and a missing or disposed one
     ''' is created and shown. With IsDialog, ShowDialog blocks, so the form returned has already
-    ''' closed.
+    ''' closed and been disposed.
     ''' </summary>
     Public Shared Function LoadForm(Optional ByVal IsDialog As Boolean = False, Optional ByVal Owner As IWin32Window = Nothing) As frmSalesReceipt
         If mForm Is Nothing OrElse mForm.IsDisposed Then
             mForm = New frmSalesReceipt
             If IsDialog Then
                 mForm.ShowDialog(Owner)
+                mForm.Dispose()
             Else
                 mForm.Show()
             End If
