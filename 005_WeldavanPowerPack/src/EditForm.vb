@@ -159,8 +159,8 @@ Public Class EditForm
 	''' <remarks></remarks>
 	Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
 
-		If mModel Is Nothing Then Return
-		If mModel.IsChild Then Return
+		If mModel Is Nothing Then MyBase.OnClosing(e) : Return
+		If mModel.IsChild Then MyBase.OnClosing(e) : Return
 
 		' A clean model is cancelled without a prompt; for a dirty one, Yes keeps the form open
 		' when ApplyEditSave returns False, and No discards the edits.

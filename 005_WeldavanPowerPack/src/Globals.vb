@@ -45,6 +45,7 @@ Module Globals
             ' Runs before Refreshing is set, so a database failure leaves the flag clear.
             DatabaseVersion = DataUtil.GetDatabaseVersion
         Catch ex As Exception
+            Splash.SplashHide()
             Throw New ApplicationException("The current database is not the newest", ex)
         End Try
 

@@ -97,7 +97,10 @@ Module SubMain
             ASM = AppSettingsManager.GetManager
         Catch ex As System.Exception
             MsgBox("Cannot load settings", MsgBoxStyle.Critical + MsgBoxStyle.OKOnly, "Brilatec PowerPack")
+            ' No message loop runs yet, so Application.Exit alone would not stop the program.
+            frm1.Dispose()
             Application.Exit()
+            End
         End Try
 
         Try
@@ -113,8 +116,10 @@ Module SubMain
         Catch ex As Exception
             MsgBox(HandleError(ex))
         Finally
-            ' Refreshing is set above before the session opens, so a failure there is cleared here.
+            ' Refreshing is set above before the session opens, so a failure there is cleared here,
+            ' and a session left open by a failed version check is ended.
             Refreshing = False
+            QBUtil.EndSessionCloseConnection()
         End Try
         frm1.Show()
     End Sub

@@ -43,6 +43,7 @@ Public Class frmInvoice
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error connecting to QB")
             Me.Close()
+            Return
         End Try
         Try
             With Me.cboCustomerList
@@ -265,6 +266,7 @@ Public Class frmInvoice
         Dim frm As New frmShippingAddressSelect()
         frm.Customer = mCustomer
         frm.ShowDialog(Me)
+        frm.Dispose()
         If Not frm.Address Is Nothing Then  'Then assign values
             Dim a As Address = frm.Address
             mInvoice.SAddress1 = a.Address1

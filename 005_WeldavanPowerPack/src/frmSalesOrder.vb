@@ -45,6 +45,7 @@ Public Class frmSalesOrder
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error connecting to QB")
             Me.Close()
+            Exit Sub
         End Try
 
         'Load the customer list into the combo
@@ -357,6 +358,7 @@ Public Class frmSalesOrder
         mDialog.Customer = mCustomer
 
         mDialog.ShowDialog(Me)
+        mDialog.Dispose()
 
         ' Address remains Nothing when the dialog closes without a selection, and then the order
         ' is left unchanged.

@@ -40,6 +40,7 @@ Public Class frmSalesReceipt
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error connecting to QB")
             Me.Close()
+            Exit Sub
         End Try
         Try
             ' Column 0 of the customer combo is hidden so only FullName shows. Clearing Text
@@ -263,6 +264,7 @@ Public Class frmSalesReceipt
         frm = New frmShippingAddressSelect
         frm.Customer = mCustomer
         frm.ShowDialog(Me)
+        frm.Dispose()
         If frm.Address Is Nothing Then Exit Sub
         Dim da As Address = frm.Address
         mSalesReceipt.SAddress1 = da.Address1
