@@ -43,6 +43,7 @@ Public Class frmInvoice
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error connecting to QB")
             Me.Close()
+            Return
         End Try
         Try
             With Me.cboCustomerList
@@ -100,12 +101,13 @@ Public Class frmInvoice
         If Not Me.cboCustomerList.Value Is Nothing Then
             Try
                 SetModel(Customer.GetCustomer(CStr(Me.cboCustomerList.SelectedRow.Cells(0).Value)))
+                If mModel Is Nothing Then Return
                 mCustomer = CType(mModel, Customer)
                 mInvoice = mCustomer.NewInvoice
                 lnkShippingAddresses.Enabled = True
-                If mModel Is Nothing Then Return
             Catch ex As Exception
                 MsgBox(ex.Message)
+                Return
             End Try
             BeginEdit()
             DataBind()
@@ -264,6 +266,7 @@ Public Class frmInvoice
         Dim frm As New frmShippingAddressSelect()
         frm.Customer = mCustomer
         frm.ShowDialog(Me)
+        frm.Dispose()
         If Not frm.Address Is Nothing Then  'Then assign values
             Dim a As Address = frm.Address
             mInvoice.SAddress1 = a.Address1
@@ -280,7 +283,7 @@ Public Class frmInvoice
     ''' <summary>
     ''' Creates and shows the form when none exists or the last one was disposed; otherwise it
     ''' brings the existing one forward. With IsDialog, ShowDialog blocks, so the form is returned
-    ''' only after it has closed.
+    ''' only after it has closed, and disposed, so the next call makes a new one.
     ''' </summary>
     Public Shared Function LoadForm(Optional ByVal IsDialog As Boolean = False, _
                       Optional ByVal Owner As System.Windows.Forms.IWin32Window = Nothing) As frmInvoice
@@ -288,6 +291,7 @@ Public Class frmInvoice
             mForm = New frmInvoice
             If IsDialog = True Then
                 mForm.ShowDialog(Owner)
+                mForm.Dispose()
             Else
                 mForm.Show()
             End If

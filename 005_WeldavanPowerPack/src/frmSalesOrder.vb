@@ -45,6 +45,7 @@ Public Class frmSalesOrder
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error connecting to QB")
             Me.Close()
+            Exit Sub
         End Try
 
         'Load the customer list into the combo
@@ -127,6 +128,9 @@ Public Class frmSalesOrder
             Try
                 SetModel(CustomerPricing.Customer.GetCustomer(CStr(cboCustomerList.SelectedRow.Cells(0).Value)))
 
+                'That's all for now.  Leave if there's no customer.
+                If mModel Is Nothing Then Exit Sub
+
                 'Cast the model into a Customer object
                 mCustomer = mModel
 
@@ -134,11 +138,9 @@ Public Class frmSalesOrder
                 mSalesOrder = mCustomer.NewSalesOrder
                 Me.lnkShippingAddresses.Enabled = True
 
-                'That's all for now.  Leave if there's no customer.
-                If mModel Is Nothing Then Exit Sub
-
             Catch ex As Exception
                 MsgBox(ex.Message)
+                Exit Sub
             End Try
 
             'Enter an edit session
@@ -356,6 +358,7 @@ Public Class frmSalesOrder
         mDialog.Customer = mCustomer
 
         mDialog.ShowDialog(Me)
+        mDialog.Dispose()
 
         ' Address remains Nothing when the dialog closes without a selection, and then the order
         ' is left unchanged.
@@ -399,7 +402,8 @@ Public Class frmSalesOrder
 
     ''' <summary>
     ''' Creates and shows a new form only when none exists or the old one has been disposed. With
-    ''' IsDialog set, ShowDialog blocks until the form closes. Otherwise the existing window is just
+    ''' IsDialog set, ShowDialog blocks until the form closes, and the closed form is disposed.
+    ''' Otherwise the existing window is just
     ''' activated, and IsDialog and Owner are ignored.
     ''' </summary>
     Public Shared Function LoadForm(Optional ByVal IsDialog As Boolean = False, Optional ByVal Owner As IWin32Window = Nothing) As frmSalesOrder
@@ -411,6 +415,7 @@ Public Class frmSalesOrder
             'Display it
             If IsDialog Then
                 mForm.ShowDialog(Owner)
+                mForm.Dispose()
             Else
                 mForm.Show()
             End If
