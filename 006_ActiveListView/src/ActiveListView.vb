@@ -81,80 +81,82 @@ Public Class ActiveListView
 
         Me.SuspendLayout()
         Me.BeginUpdate()
+        Try
 
-        ' MyBase.Clear drops the base headers as well as the rows. The DataColumnHeader objects
-        ' themselves are then added, so width and alignment set on them show directly.
-        If mFieldsChanged Then
-            mFieldsChanged = False
-            MyBase.Clear()
+            ' MyBase.Clear drops the base headers as well as the rows. The DataColumnHeader objects
+            ' themselves are then added, so width and alignment set on them show directly.
+            If mFieldsChanged Then
+                mFieldsChanged = False
+                MyBase.Clear()
 
-            If mColumns.Count = 0 Then
-                MyBase.Columns.Add(New DataColumnHeader)
-            Else
-                For i As Int32 = 0 To mColumns.Count - 1
-                    MyBase.Columns.Add(mColumns(i))
-                Next
-            End If
-
-        End If
-
-        ' With user sorting off, every bind re-sorts by the column whose Field equals SortField.
-        If Not mUserSort Then SortByColumn(GetSortColumn())
-
-        mAddingItems = True
-        ' Element x of the resolved list becomes row x, so rows follow the list's current order,
-        ' which for a sorted DataView is the sorted order.
-        Dim ds As IList = InnerDataSource() ' mDataSource
-        For x As Integer = 0 To ds.Count - 1
-            Dim row As DataItem = New DataItem
-
-            If mKeyField <> "" Then
-                row.Key = GetField(ds(x), mKeyField).ToString
-                ' GetField reports a missing member as text starting with "No such value", which
-                ' is 13 characters. A KeyField naming nothing readable therefore stops the bind
-                ' with an exception.
-                If Strings.Left(row.Key, 13) = "No such value" Then Throw New Exception("Cannot get key value from property '" & mKeyField & "'")
-            End If
-            ' The first column fills the item's own Text (sub-item 0) and is never formatted.
-            ' Columns 1 onward become added sub-items in header order.
-            row.Text = GetField(ds(x), mColumns(0).Field).ToString
-            For y As Integer = 1 To mColumns.Count - 1
-                Dim str As String
-                If mColumns(y).Format = "" Then
-                    str = GetField(ds(x), mColumns(y).Field).ToString
+                If mColumns.Count = 0 Then
+                    MyBase.Columns.Add(New DataColumnHeader)
                 Else
-                    ' The raw value is read so that Format can apply to it. For example, a Decimal
-                    ' 1234.5 with Format "N2" becomes "1,234.50" under an en-US culture, because
-                    ' passing Nothing as the provider uses the current culture.
-                    Dim val As Object = GetFieldValue(ds(x), mColumns(y).Field)
-                    Try
-                        If TypeOf (val) Is IFormattable Then
-                            str = DirectCast(val, IFormattable).ToString(mColumns(y).Format, Nothing)
-                        Else
-                            str = Format(val, mColumns(y).Format)
-                        End If
-                    Catch ex As Exception
-                        ' If formatting throws, the unformatted ToString text is shown instead of
-                        ' failing the bind.
-                        str = val.ToString
-                    End Try
+                    For i As Int32 = 0 To mColumns.Count - 1
+                        MyBase.Columns.Add(mColumns(i))
+                    Next
                 End If
-                row.SubItems.Add(str)
+
+            End If
+
+            ' With user sorting off, every bind re-sorts by the column whose Field equals SortField.
+            If Not mUserSort Then SortByColumn(GetSortColumn())
+
+            mAddingItems = True
+            ' Element x of the resolved list becomes row x, so rows follow the list's current order,
+            ' which for a sorted DataView is the sorted order.
+            Dim ds As IList = InnerDataSource() ' mDataSource
+            For x As Integer = 0 To ds.Count - 1
+                Dim row As DataItem = New DataItem
+
+                If mKeyField <> "" Then
+                    row.Key = GetField(ds(x), mKeyField).ToString
+                    ' GetField reports a missing member as text starting with "No such value", which
+                    ' is 13 characters. A KeyField naming nothing readable therefore stops the bind
+                    ' with an exception.
+                    If Strings.Left(row.Key, 13) = "No such value" Then Throw New Exception("Cannot get key value from property '" & mKeyField & "'")
+                End If
+                ' The first column fills the item's own Text (sub-item 0) and is never formatted.
+                ' Columns 1 onward become added sub-items in header order.
+                row.Text = GetField(ds(x), mColumns(0).Field).ToString
+                For y As Integer = 1 To mColumns.Count - 1
+                    Dim str As String
+                    If mColumns(y).Format = "" Then
+                        str = GetField(ds(x), mColumns(y).Field).ToString
+                    Else
+                        ' The raw value is read so that Format can apply to it. For example, a Decimal
+                        ' 1234.5 with Format "N2" becomes "1,234.50" under an en-US culture, because
+                        ' passing Nothing as the provider uses the current culture.
+                        Dim val As Object = GetFieldValue(ds(x), mColumns(y).Field)
+                        Try
+                            If TypeOf (val) Is IFormattable Then
+                                str = DirectCast(val, IFormattable).ToString(mColumns(y).Format, Nothing)
+                            Else
+                                str = Format(val, mColumns(y).Format)
+                            End If
+                        Catch ex As Exception
+                            ' If formatting throws, the unformatted ToString text is shown instead of
+                            ' failing the bind.
+                            str = val.ToString
+                        End Try
+                    End If
+                    row.SubItems.Add(str)
+                Next
+                ' Goes into the keyed collection first, which assigns a GUID key when Key is empty and
+                ' throws on a key already present.
+                Items.Add(row)
+
+                If mDefaultImageIndex >= 0 Then row.ImageIndex = mDefaultImageIndex
+
+                ' Adding to the base list is what makes the row visible.
+                MyBase.Items.Add(row)
+                RaiseEvent OnAddedItem(row)
             Next
-            ' Goes into the keyed collection first, which assigns a GUID key when Key is empty and
-            ' throws on a key already present.
-            Items.Add(row)
-
-            If mDefaultImageIndex >= 0 Then row.ImageIndex = mDefaultImageIndex
-
-            ' Adding to the base list is what makes the row visible.
-            MyBase.Items.Add(row)
-            RaiseEvent OnAddedItem(row)
-        Next
-
-        mAddingItems = False
-        Me.EndUpdate()
-        Me.ResumeLayout()
+        Finally
+            mAddingItems = False
+            Me.EndUpdate()
+            Me.ResumeLayout()
+        End Try
     End Sub
 
     ''' <summary>
@@ -363,10 +365,10 @@ Public Class ActiveListView
                         ' characters to detect a bad key field.
                         Return "No such value " & FieldName
                     Else
-                        Return fi.GetValue(obj).ToString
+                        Return Convert.ToString(fi.GetValue(obj))
                     End If
                 Else
-                    Return pi.GetValue(obj, Nothing).ToString
+                    Return Convert.ToString(pi.GetValue(obj, Nothing))
                 End If
             Catch ex As Exception
                 ' A getter that throws does not stop the bind; the exception message becomes the
@@ -454,7 +456,7 @@ Public Class ActiveListView
         MyBase.OnColumnClick(e)
         If Not mUserSort Then Exit Sub
 
-        SortByColumn(e.Column)
+        SortByColumn(e.Column, True)
         ' The sort's own ListChanged rebind was skipped under mSorting, so the rows are rebuilt
         ' here in the new order.
         DataBind()
@@ -462,7 +464,7 @@ Public Class ActiveListView
 
     ''' <summary>
     ''' Returns the index of the first header whose Field equals SortField, or -1 when SortField is
-    ''' empty.
+    ''' empty or no header matches.
     ''' </summary>
     Private Function GetSortColumn() As Integer
         If mSortField = "" Then Return -1
@@ -473,29 +475,32 @@ Public Class ActiveListView
             End If
             header = Nothing
         Next
+        Return -1
     End Function
 
     ' private sub: SortByColumn
     '
-    Private Sub SortByColumn(ByVal column As Integer)
+    Private Sub SortByColumn(ByVal column As Integer, Optional ByVal Toggle As Boolean = False)
         If mSorting Then Exit Sub
         mSorting = True
 
         If column >= 0 Then
-            ' Sorting relies on the resolved list being an IBindingList, as a DataView is. An
-            ' empty list leaves the sort state and arrows untouched.
-            Dim ds As IBindingList = DirectCast(InnerDataSource(), IBindingList)
-            If ds.Count = 0 Then GoTo exit_sub
+            ' Sorting relies on the resolved list being an IBindingList, as a DataView is. Any
+            ' other list, or an empty one, leaves the sort state and arrows untouched.
+            Dim ds As IBindingList = TryCast(InnerDataSource(), IBindingList)
+            If ds Is Nothing OrElse ds.Count = 0 Then GoTo exit_sub
 
             ' The sort property is found by the column's Field, case-sensitively, among the
-            ' properties of the first element's type.
+            ' properties of the first element, which for a DataRowView are its table's columns.
             Dim propDesc As PropertyDescriptor = _
-                TypeDescriptor.GetProperties(ds(0).GetType).Find(mColumns(column).Field, False)
+                TypeDescriptor.GetProperties(ds(0)).Find(mColumns(column).Field, False)
 
             ' Clicking the already-sorted property toggles direction, so two clicks on one header
-            ' give ascending, then descending.
-            If ds.SortProperty Is propDesc Then
-                If ds.SortDirection = ListSortDirection.Ascending Then
+            ' give ascending, then descending. Without Toggle, as on a rebind, it keeps its direction.
+            If propDesc.Equals(ds.SortProperty) Then
+                If Not Toggle Then
+                    ds.ApplySort(propDesc, ds.SortDirection)
+                ElseIf ds.SortDirection = ListSortDirection.Ascending Then
                     ds.ApplySort(propDesc, ListSortDirection.Descending)
                 Else
                     ds.ApplySort(propDesc, ListSortDirection.Ascending)
@@ -844,49 +849,50 @@ exit_sub:
         Me.SuspendLayout()
         Me.BeginUpdate()
         mAddingItems = True
+        Try
 
-        Dim header As DataColumnHeader
-        Dim row As DataItem = New DataItem
+            Dim header As DataColumnHeader
+            Dim row As DataItem = New DataItem
 
-        header = mColumns(0)
-        If mKeyField <> "" Then
-            row.Key = GetField(obj, mKeyField).ToString
-            If Strings.Left(row.Key, 13) = "No such value" Then Throw New Exception("Cannot get key value from property '" & mKeyField & "'")
-        End If
-        row.Text = GetField(obj, header.Field).ToString
-        For y As Integer = 1 To mColumns.Count - 1
-            header = mColumns(y)
-            Dim str As String
-            If header.Format = "" Then
-                str = GetField(obj, header.Field).ToString
-            Else
-                Dim val As Object = GetFieldValue(obj, header.Field)
-                Try
-                    If TypeOf (val) Is IFormattable Then
-                        str = DirectCast(val, IFormattable).ToString(header.Format, Nothing)
-                    Else
-                        str = Format(val, header.Format)
-                    End If
-                Catch ex As Exception
-                    str = val.ToString
-                End Try
+            header = mColumns(0)
+            If mKeyField <> "" Then
+                row.Key = GetField(obj, mKeyField).ToString
+                If Strings.Left(row.Key, 13) = "No such value" Then Throw New Exception("Cannot get key value from property '" & mKeyField & "'")
             End If
-            row.SubItems.Add(str)
-        Next
-        Items.Add(row)
+            row.Text = GetField(obj, header.Field).ToString
+            For y As Integer = 1 To mColumns.Count - 1
+                header = mColumns(y)
+                Dim str As String
+                If header.Format = "" Then
+                    str = GetField(obj, header.Field).ToString
+                Else
+                    Dim val As Object = GetFieldValue(obj, header.Field)
+                    Try
+                        If TypeOf (val) Is IFormattable Then
+                            str = DirectCast(val, IFormattable).ToString(header.Format, Nothing)
+                        Else
+                            str = Format(val, header.Format)
+                        End If
+                    Catch ex As Exception
+                        str = val.ToString
+                    End Try
+                End If
+                row.SubItems.Add(str)
+            Next
+            Items.Add(row)
 
-        If mDefaultImageIndex >= 0 Then row.ImageIndex = mDefaultImageIndex
+            If mDefaultImageIndex >= 0 Then row.ImageIndex = mDefaultImageIndex
 
-        MyBase.Items.Add(row)
-        RaiseEvent OnAddedItem(row)
+            MyBase.Items.Add(row)
+            RaiseEvent OnAddedItem(row)
 
-        mAddingItems = False
-
-        row.Selected = True
-        row.EnsureVisible()
-
-        Me.EndUpdate()
-        Me.ResumeLayout()
+            row.Selected = True
+            row.EnsureVisible()
+        Finally
+            mAddingItems = False
+            Me.EndUpdate()
+            Me.ResumeLayout()
+        End Try
     End Sub
 
     ''' <summary>
@@ -953,7 +959,8 @@ exit_sub:
     End Sub
 
     ''' <summary>
-    ''' Removes the first row with this key from the displayed list through ListViewItem.Remove.
+    ''' Removes the first row with this key from the keyed collection, whose ItemRemoved handler
+    ''' takes it off the display.
     ''' </summary>
     Protected Sub RemoveItem(ByVal Key As String)
         Me.SuspendLayout()
@@ -961,7 +968,7 @@ exit_sub:
 
         For x As Int32 = 0 To Items.Count - 1
             If Items(x).Key = Key Then
-                Items(x).Remove()
+                Items.Remove(Items(x))
                 Exit For
             End If
         Next
@@ -1006,19 +1013,26 @@ exit_sub:
 
     Private Sub mDataItems_ItemAdded(ByVal itm As ActiveListView.DataItem) Handles mDataItems.ItemAdded
         ' Only rows added from outside DataBind and AddItem get this far, such as through
-        ' Items.Add(DataItem). For those, the whole list is rebuilt from the source and re-sorted.
+        ' Items.Add(DataItem). For those, the whole list is rebuilt from the source and re-sorted,
+        ' and a row the source does not hold is added back after it.
         If mAddingItems Then Exit Sub
         Dim k As String = itm.Key
         DataBind()
 
-        ' With user sorting on, the last clicked column is re-applied; otherwise the SortField
-        ' column is used.
+        ' With user sorting on, the last clicked column is re-applied in its direction; otherwise
+        ' the SortField column is used.
         If mUserSort Then
             SortByColumn(mLastSorted)
         Else
             SortByColumn(GetSortColumn())
         End If
 
+        If Items(k) Is Nothing Then
+            mAddingItems = True
+            Items.Add(itm)
+            mAddingItems = False
+            MyBase.Items.Add(itm)
+        End If
         itm = Items(k)
     End Sub
 
@@ -1073,11 +1087,12 @@ exit_sub:
     End Sub
 
     ''' <summary>
-    ''' Does the same lookup as GetField's reflection branch but returns the raw value, so a column
-    ''' Format can work on numbers and dates. A missing member still comes back as the "No such
-    ''' value" text.
+    ''' Does the same lookup as GetField's DataRowView and reflection branches but returns the raw
+    ''' value, so a column Format can work on numbers and dates. A missing member still comes back
+    ''' as the "No such value" text.
     ''' </summary>
     Private Function GetFieldValue(ByVal obj As Object, ByVal FieldName As String) As Object
+        If TypeOf (obj) Is DataRowView Then Return DirectCast(obj, DataRowView)(FieldName)
         Try
             Dim pi As System.Reflection.PropertyInfo
             Dim fi As System.Reflection.FieldInfo

@@ -95,6 +95,14 @@ Public Class BinderTests
         Public Sub ClickHeader(ByVal Column As Integer)
             OnColumnClick(New ColumnClickEventArgs(Column))
         End Sub
+
+        Public Sub AddRow(ByVal obj As Object)
+            AddItem(obj)
+        End Sub
+
+        Public Sub RemoveRow(ByVal Key As String)
+            RemoveItem(Key)
+        End Sub
     End Class
 
     ''' <summary>
@@ -177,6 +185,58 @@ Public Class BinderTests
             lv.ClickHeader(1)
             Assert.Equal("York,Bath,Ayr", Cities(lv))
             Assert.Equal(1, lv.Columns(1).ImageIndex)
+
+            ' A row removed by key can be added again; a failed add or bind leaves later adds working.
+            lv.RemoveRow("2")
+            lv.AddRow(a("2"))
+            Assert.Equal("York,Ayr,Bath", Cities(lv))
+            Assert.ThrowsAny(Of Exception)(Sub() lv.AddRow(a("2")))
+            ' A row added through Items is shown, and the sort keeps its direction.
+            lv.Items.Add(New ActiveListView.ActiveListView.DataItem("X", 2))
+            Assert.Equal("York,Bath,Ayr,", Cities(lv))
+            Assert.Equal(1, lv.Columns(1).ImageIndex)
+            lv.KeyField = "Town"
+            Assert.ThrowsAny(Of Exception)(Sub() lv.DataSource = a)
+            lv.KeyField = "ID"
+            lv.Items.Add(New ActiveListView.ActiveListView.DataItem("Y", 2))
+            Assert.Equal("York,Bath,Ayr,", Cities(lv))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AddressListBindsATableAndAnArray()
+        Dim t As New DataTable
+        t.Columns.Add("ID", GetType(Integer))
+        t.Columns.Add("City", GetType(String))
+        t.Rows.Add(1, "York")
+        t.Rows.Add(2, "Bath")
+        t.Rows.Add(3, "Ayr")
+        Using lv As New AddressList
+            lv.AutoDiscover = False
+            lv.KeyField = "ID"
+            lv.Columns.Add("ID", "ID", 50, HorizontalAlignment.Left, "", False)
+            lv.Columns.Add("City", "City", 100, HorizontalAlignment.Left, "", False)
+            lv.Columns.Add("No", "ID", 50, HorizontalAlignment.Left, "D3", False)
+            lv.DataSource = t
+            Assert.Equal("002", lv.Items("2").SubItems(2).Text)
+            lv.ClickHeader(1)
+            Assert.Equal("Ayr,Bath,York", Cities(lv))
+            lv.ClickHeader(1)
+            Assert.Equal("York,Bath,Ayr", Cities(lv))
+
+            ' A plain array shows an empty city as blank and ignores header clicks.
+            lv.DataSource = New Addr() {New Addr(1, "York"), New Addr(2, Nothing)}
+            Assert.Equal("York,", Cities(lv))
+            lv.ClickHeader(1)
+            Assert.Equal("York,", Cities(lv))
+
+            ' With user sorting off, every bind sorts the same way.
+            Dim a As New Addrs(New Addr(1, "York"), New Addr(2, "Bath"))
+            lv.AllowUserSort = False
+            lv.SortField = "City"
+            lv.DataSource = a
+            lv.DataSource = a
+            Assert.Equal("Bath,York", Cities(lv))
         End Using
     End Sub
 
