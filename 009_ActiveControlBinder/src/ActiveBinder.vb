@@ -539,7 +539,7 @@ Public Class TextBoxConnector
         ' culture.
         If mFormat = "" Then
             If mFormatDelgate Is Nothing Then
-                mTextBox.Text = CallByName(mPropertyOwner, mPropertyName, CallType.Get).ToString
+                mTextBox.Text = Convert.ToString(CallByName(mPropertyOwner, mPropertyName, CallType.Get))
             Else
                 ' The delegate gets the raw property value and String as the target type, and
                 ' must leave a non-Nothing value in args.Value.
@@ -564,7 +564,7 @@ Public Class TextBoxConnector
             If mFormatDelgate Is Nothing Then
                 ' The event payload is displayed directly rather than re-reading the owner
                 ' property.
-                mTextBox.Text = Evt.Value.ToString
+                mTextBox.Text = Convert.ToString(Evt.Value)
             Else
                 Dim args As New ConvertEventArgs( _
                     Evt.Value, GetType(String))
@@ -637,7 +637,7 @@ Public Class TextBoxConnector
             ByVal e As System.EventArgs)
         If mPropertyOwner Is Nothing Then Exit Sub
         Dim str As String = _
-            CallByName(mPropertyOwner, mPropertyName, CallType.Get).ToString
+            Convert.ToString(CallByName(mPropertyOwner, mPropertyName, CallType.Get))
         If mFormat = "" Then
             If mFormatDelgate Is Nothing Then
                 mTextBox.Text = str
@@ -733,7 +733,7 @@ Public Class DateTimePickerConnector
     Protected Friend Overrides Sub PropertyToControl()
         If mInEvent Then Exit Sub
         mInEvent = True
-        Dim str As String = CallByName(mPropertyOwner, mPropertyName, CallType.Get).ToString
+        Dim str As String = Convert.ToString(CallByName(mPropertyOwner, mPropertyName, CallType.Get))
         ' An empty string from the property means no date: the box is unchecked and a
         ' single-space custom format makes the picker appear blank. Any other string must
         ' parse with CDate, or the conversion throws.

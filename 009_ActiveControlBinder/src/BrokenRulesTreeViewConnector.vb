@@ -28,8 +28,11 @@ Public Class BrokenRulesTreeViewConnector
             Return
         End If
         mInEvent = True
-        FillTreeView()
-        mInEvent = False
+        Try
+            FillTreeView()
+        Finally
+            mInEvent = False
+        End Try
     End Sub
 
     ''' <summary>
@@ -46,8 +49,11 @@ Public Class BrokenRulesTreeViewConnector
         End If
 
         mInEvent = True
-        FillTreeView()
-        mInEvent = False
+        Try
+            FillTreeView()
+        Finally
+            mInEvent = False
+        End Try
     End Sub
 
     Protected Friend Overrides Sub ControlToProperty()

@@ -40,7 +40,7 @@ Public Class ComboBoxConnector
             Return
         End If
         mInEvent = True
-        mComboBox.Text = CallByName(mPropertyOwner, mPropertyName, CallType.Get).ToString
+        mComboBox.Text = Convert.ToString(CallByName(mPropertyOwner, mPropertyName, CallType.Get))
         mInEvent = False
     End Sub
 
@@ -57,7 +57,9 @@ Public Class ComboBoxConnector
         ' may no longer be in the list.
         If Evt.Name = mReloadEvent Then
             LoadComboBox()
-            mComboBox.Text = CallByName(mPropertyOwner, mPropertyName, CallType.Get).ToString
+            mInEvent = True
+            mComboBox.Text = Convert.ToString(CallByName(mPropertyOwner, mPropertyName, CallType.Get))
+            mInEvent = False
         Else
             mInEvent = True
             mComboBox.Text = Evt.Value

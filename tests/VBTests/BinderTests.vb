@@ -36,6 +36,12 @@ Public Class BinderTests
                 End If
             End Set
         End Property
+
+        Public ReadOnly Property Names() As Object()
+            Get
+                Return New Object() {"Ann", "Bob"}
+            End Get
+        End Property
     End Class
 
     Public Class Addr
@@ -137,6 +143,29 @@ Public Class BinderTests
 
             d.Name = "Cy"
             Assert.Equal("Cy", tb.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EmptyValueShowsBlankAndBindingsGoOn()
+        Dim d As New Doc(Nothing)
+        Using f As New Form, other As New TextBox, tb As New TextBox, cb As New ComboBox, dtp As New DateTimePicker, m As New BinderManager
+            f.Controls.AddRange(New Control() {other, tb, cb, dtp})
+            With m.Add(d)
+                .Add("Name", tb, "", False)
+                .Add("Name", cb, "Names")
+            End With
+            m.Add(New Doc(Nothing)).Add("Name", dtp)
+            Assert.False(dtp.Checked)
+            f.ActiveControl = tb
+            f.ActiveControl = other
+            Assert.Equal("", tb.Text)
+
+            cb.SelectedIndex = 1
+            Assert.Equal("Bob", d.Name)
+            Assert.Equal("Bob", tb.Text)
+            d.Name = Nothing
+            Assert.Equal("", tb.Text)
         End Using
     End Sub
 
