@@ -4,8 +4,8 @@ Imports CSLA
 Imports Xunit
 
 ''' <summary>
-''' The document forms' bindings (009_ActiveControlBinder) and the ship-to address list
-''' (006_ActiveListView), driven with small CSLA business objects.
+''' The document forms' bindings (ActiveControlBinder) and the ship-to address list
+''' (ActiveListView), driven with small CSLA business objects.
 ''' </summary>
 Public Class BinderTests
 

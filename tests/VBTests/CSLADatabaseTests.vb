@@ -7,7 +7,7 @@ Imports Mono.Data.Sqlite
 Imports Xunit
 
 ''' <summary>
-''' The SQL Server classes of 003_CSLA, each on a database the test makes in the file that the
+''' The SQL Server classes of CSLA, each on a database the test makes in the file that the
 ''' test project's appSettings DB:Sql or DB:Security names.
 ''' </summary>
 Public Class CSLADatabaseTests
@@ -113,7 +113,7 @@ Public Class CSLADatabaseTests
   <Fact()> _
   Public Sub ObjectManagerCreatesAddsAndRetrievesByPrimaryKey()
     MakeDatabase("Sql", "")
-    ' SqlObjectManager takes 003's SqlConnection, whose name System.Data also holds.
+    ' SqlObjectManager takes CSLA's SqlConnection, whose name System.Data also holds.
     Dim cn As Object = Activator.CreateInstance(GetType(SqlObjectManager).Assembly.GetType("System.Data.SqlClient.SqlConnection"), ConfigurationManager.AppSettings("DB:Sql"))
     cn.Open()
     Try

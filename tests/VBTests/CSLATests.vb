@@ -2,7 +2,7 @@ Imports CSLA
 Imports Xunit
 
 ''' <summary>
-''' The business-object layer of 003_CSLA, driven through small subclasses of its Active bases:
+''' The business-object layer of CSLA, driven through small subclasses of its Active bases:
 ''' undo, rules and save, dirty tracking through observers, deleted children, the cache, the log,
 ''' the broken-rules text and the SQL text generator.
 ''' </summary>
