@@ -14,20 +14,20 @@ namespace Observer
 
 		public static void Register(string Channel, ISubscriber Subscriber)
 		{
-			System.Collections.ArrayList newList;
+			System.Collections.ArrayList subs;
 
 			// if it doesn't exist the Channel we have to create it
 			if (!mChannels.ContainsKey(Channel))
 			{
-				newList = new System.Collections.ArrayList();
-				mChannels.Add(Channel, newList);
+				subs = new System.Collections.ArrayList();
+				mChannels.Add(Channel, subs);
 			}
 
 			// we add the subscriber
-			newList = (System.Collections.ArrayList)mChannels[Channel];
+			subs = (System.Collections.ArrayList)mChannels[Channel];
 			// The Contains check keeps a subscriber registered only once per channel, so it gets
 			// one notification per event.
-			if (!newList.Contains(Subscriber)) newList.Add(Subscriber);
+			if (!subs.Contains(Subscriber)) subs.Add(Subscriber);
 		}
 
 		public static void Unregister(string Channel, ISubscriber Subscriber)
@@ -39,7 +39,7 @@ namespace Observer
 				(System.Collections.ArrayList)mChannels[Channel];
 				if (subs.Contains(Subscriber)) subs.Remove(Subscriber);
 
-				// Removing empty channels lets get_Subscribers report 0 for them.
+				// Removing empty channels lets Subscribers report 0 for them.
 				if (subs.Count == 0) mChannels.Remove(Channel);
 			}
 		}
@@ -100,7 +100,7 @@ namespace Observer
 		/// Returns 0 for unknown channels; for example, after the last Unregister the channel is
 		/// gone, so the result is 0.
 		/// </summary>
-		public static int get_Subscribers(string Channel)
+		public static int Subscribers(string Channel)
 		{
 			int value = 0;
 

@@ -44,7 +44,7 @@ namespace CSTests
             EventChannels.Unregister("Prices", subscriber);
             EventChannels.Publish(publisher, "Prices", "Changed", 13);
             Assert.Single(subscriber.Received);
-            Assert.Equal(0, EventChannels.get_Subscribers("Prices"));
+            Assert.Equal(0, EventChannels.Subscribers("Prices"));
         }
 
         [Fact]
