@@ -25,20 +25,20 @@ Public Class QBReboot
             MsgBox("Cannot find a QuickBooks installation on your computer")
             Return al
         End If
-        Dim s() As String
+        Dim subKeyNames() As String
         Dim strKey As String
         Dim element As QBInstallationInfo
-        s = rk.GetSubKeyNames
-        For Each strKey In s
-            Dim temp() As String
-            temp = GetKeyWithInfo(rk.OpenSubKey(strKey))
+        subKeyNames = rk.GetSubKeyNames
+        For Each strKey In subKeyNames
+            Dim info() As String
+            info = GetKeyWithInfo(rk.OpenSubKey(strKey))
 
-            If IsNumeric(strKey) AndAlso (temp(0) <> "" Or temp(1) <> "") Then
+            If IsNumeric(strKey) AndAlso (info(0) <> "" Or info(1) <> "") Then
                 element = New QBInstallationInfo
                 ' Cuts the stored path after its last backslash, so "C:\App\bin\app.exe" becomes
                 ' "C:\App\bin\".
-                element.Path = temp(0).Substring(0, temp(0).LastIndexOf("\") + 1)
-                element.ProductName = temp(1)
+                element.Path = info(0).Substring(0, info(0).LastIndexOf("\") + 1)
+                element.ProductName = info(1)
                 ' The subkey name is the version, so "19.0" gives 19.0; a non-numeric name is
                 ' skipped above.
                 element.ProductVersion = CType(strKey, Single)
@@ -50,29 +50,29 @@ Public Class QBReboot
     Private Shared Function GetInstallationInfo(ByVal Key As Microsoft.Win32.RegistryKey) As String()
         ' Three slots; only 0 (Path) and 1 (Product) are filled, and a missing value leaves its
         ' slot Nothing.
-        Dim temp(2) As String
+        Dim info(2) As String
         If Key.GetValueNames.Length > 0 Then
             Dim Value As String
-            Dim str() As String = Key.GetValueNames
-            For Each Value In str
+            Dim valueNames() As String = Key.GetValueNames
+            For Each Value In valueNames
                 If Value = "Path" Then
-                    temp(0) = Key.GetValue(Value)
+                    info(0) = Key.GetValue(Value)
                 End If
                 If Value = "Product" Then
-                    temp(1) = Key.GetValue(Value)
+                    info(1) = Key.GetValue(Value)
                 End If
             Next
         End If
-        Return temp
+        Return info
     End Function
     Private Shared Function GetKeyWithInfo(ByVal Key As Microsoft.Win32.RegistryKey) As String()
-        Dim temp() As String = GetInstallationInfo(Key)
+        Dim info() As String = GetInstallationInfo(Key)
         Dim buffer(2) As String
-        If temp(0) <> "" Or temp(0) <> "" Then Return temp
+        If info(0) <> "" Or info(0) <> "" Then Return info
         'If we get to this point we need to iterate through the subkeys.
         If Key.GetSubKeyNames.Length > 0 Then
-            Dim str() As String = Key.GetSubKeyNames
-            For Each strKey As String In str
+            Dim subKeyNames() As String = Key.GetSubKeyNames
+            For Each strKey As String In subKeyNames
                 ' Returns inside the loop, so only the first subkey at each level is searched.
                 Return GetKeyWithInfo(Key.OpenSubKey(strKey))
             Next
