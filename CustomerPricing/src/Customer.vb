@@ -557,7 +557,7 @@ Private Overloads Sub Fetch(ByVal Criteria As Object, Optional ByVal CloseConnec
 
 
     'First to do is open the Connection and begin the Session
-    QBUtil.OpenConnectionBeginSession(2, 1)
+    QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
     ' A new request is begun on QBUtil before the customer query is appended to
     ' QBUtil.msgSetRequest.
     QBUtil.BeginNewQBRequest()
@@ -592,7 +592,7 @@ Private Overloads Sub Fetch(ByVal Criteria As Object, Optional ByVal CloseConnec
         ' When the response type and detail type are not the expected pair, the method returns
         ' here: nothing is loaded, the object is not marked old and its rules are not
         ' rechecked.
-        If QBResponseType = CType(1015, QBFC4Lib.ENResponseType) And QBObjectType = CType(429, QBFC4Lib.ENObjectType) Then
+        If QBResponseType = QBFC4Lib.ENResponseType.rtCustomerQueryRs And QBObjectType = QBFC4Lib.ENObjectType.otCustomerRetList Then
             CustomerRetList = CType(QBResponse.Detail, QBFC4Lib.ICustomerRetList)
         Else
             Exit Sub

@@ -190,7 +190,7 @@ Public Class CustomerProducts
         ' A session is opened only if none is running, but the Finally block ends it in every
         ' case, so a session the caller had open does not survive this call.
         If QBUtil.SessionBegun = False Then
-            QBUtil.OpenConnectionBeginSession(2, 1)
+            QBUtil.OpenConnectionBeginSession(ENConnectionType.ctLocalQBDLaunchUI, ENOpenMode.omMultiUser)
         End If
         ' Starts an empty request set, so the invoice query appended next is the only request and
         ' its reply is response 0.

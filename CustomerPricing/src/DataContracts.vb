@@ -360,7 +360,7 @@ Public Class CustomerList : Inherits CSLA.ActiveReadOnlyCollectionBase
         ' Open the session qbXML Document.
         If QBUtil.SessionBegun = False Then
             ' Reuses a session that is already open instead of opening a second one.
-            QBUtil.OpenConnectionBeginSession(2, 1)
+            QBUtil.OpenConnectionBeginSession(ENConnectionType.ctLocalQBDLaunchUI, ENOpenMode.omMultiUser)
         End If
 
         ' Starts a fresh request set, so the customer query is the only request sent.

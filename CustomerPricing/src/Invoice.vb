@@ -509,7 +509,7 @@ Public Class Invoice
         Dim TxnID As String
         Dim ItemLine As QBFC4Lib.IInvoiceLineAdd
 
-        QBUtil.OpenConnectionBeginSession(2, 1)
+        QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
 
         'Prepare Request
         QBUtil.BeginNewQBRequest()

@@ -149,7 +149,7 @@ Public Class ProductList
 
 
         If Not SessionBegun Then
-            OpenConnectionBeginSession(2, 1)
+            OpenConnectionBeginSession(ENConnectionType.ctLocalQBDLaunchUI, ENOpenMode.omMultiUser)
         End If
         BeginNewQBRequest()
 

@@ -521,7 +521,7 @@ Public Class SalesReceipt
     Public Sub Update(ByVal Customer As Customer)
         ' Opens the connection and session before the first request; both exit paths below end
         ' with EndSessionCloseConnection.
-        QBUtil.OpenConnectionBeginSession(2, 1)
+        QBUtil.OpenConnectionBeginSession(ENConnectionType.ctLocalQBDLaunchUI, ENOpenMode.omMultiUser)
         QBUtil.BeginNewQBRequest()
         Dim ReceiptID As String
         Try
@@ -1236,7 +1236,7 @@ Public Class SalesOrder
     ''' when the version allows. The session is closed on both paths.
     ''' </summary>
     Public Sub Update(ByVal Customer As Customer)
-        QBUtil.OpenConnectionBeginSession(2, 1)
+        QBUtil.OpenConnectionBeginSession(ENConnectionType.ctLocalQBDLaunchUI, ENOpenMode.omMultiUser)
         QBUtil.BeginNewQBRequest()
         Try
             Dim OrderAdd As ISalesOrderAdd = QBUtil.msgSetRequest.AppendSalesOrderAddRq

@@ -65,7 +65,7 @@ Public Class SalesRepList
 
 
         If Not SessionBegun Then
-            OpenConnectionBeginSession(2, 1)
+            OpenConnectionBeginSession(ENConnectionType.ctLocalQBDLaunchUI, ENOpenMode.omMultiUser)
         End If
         BeginNewQBRequest()
 

@@ -67,7 +67,7 @@ Public Class ShipMethodList
 
 
         If Not SessionBegun Then
-            OpenConnectionBeginSession(2, 1)
+            OpenConnectionBeginSession(ENConnectionType.ctLocalQBDLaunchUI, ENOpenMode.omMultiUser)
         End If
         BeginNewQBRequest()
 

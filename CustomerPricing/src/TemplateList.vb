@@ -52,7 +52,7 @@ Public Class TemplateList
     Protected Sub Fetch(ByVal Criteria As Object, Optional ByVal CloseConnection As Boolean = False)
 
         If Not SessionBegun Then
-            OpenConnectionBeginSession(2, 1)
+            OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
         End If
         BeginNewQBRequest()
 
