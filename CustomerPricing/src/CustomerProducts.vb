@@ -2,7 +2,6 @@ Imports CSLA.Data
 Imports System.Data.SqlClient
 Imports System.Data
 Imports QBFC4Lib
-Imports constants = QBFC4Lib
 Imports CSLA
 
 
@@ -219,13 +218,13 @@ Public Class CustomerProducts
                 Dim CurrentInvoice As IInvoiceRet
                 Dim ResponseItem As Integer
 
-                Dim typeDetail As constants.ENResponseType
+                Dim typeDetail As ENResponseType
                 typeDetail = resp.Type.GetValue()
                 Dim type As ENObjectType
                 type = resp.Detail.Type.GetValue
                 ' Detail is cast to an invoice list only after both the response type and the
                 ' detail object type confirm invoices. Any other reply is skipped silently.
-                If (typeDetail = constants.ENResponseType.rtInvoiceQueryRs) And (type = ENObjectType.otInvoiceRetList) Then
+                If (typeDetail = ENResponseType.rtInvoiceQueryRs) And (type = ENObjectType.otInvoiceRetList) Then
 
                     Dim txnRetList As IInvoiceRetList
                     txnRetList = resp.Detail
@@ -278,9 +277,9 @@ Public Class CustomerProducts
                                                             ' Price with nothing to tell them apart. Any other
                                                             ' ortype leaves Price at its initial zero.
                                                             Select Case CurrentLineItemRet.InvoiceLineRet.ORRate.ortype
-                                                                Case 0
+                                                                Case ENORRate.orrRate
                                                                     NewQBTxnProduct.Price = QBUtil.GetSafeDouble(CurrentLineItemRet.InvoiceLineRet.ORRate.Rate)
-                                                                Case 1
+                                                                Case ENORRate.orrRatePercent
                                                                     NewQBTxnProduct.Price = QBUtil.GetSafePercent(CurrentLineItemRet.InvoiceLineRet.ORRate.RatePercent)
                                                             End Select
                                                         Else
@@ -397,11 +396,11 @@ skipItem:
                 resp = QBUtil.GetQBResponse(0)
 
                 If Not resp Is Nothing Then
-                    Dim typeDetail As constants.ENResponseType
+                    Dim typeDetail As ENResponseType
                     typeDetail = resp.Type.GetValue()
                     Dim type As ENObjectType
                     type = resp.Detail.Type.GetValue
-                    If (typeDetail = constants.ENResponseType.rtSalesOrderQueryRs) And (type = ENObjectType.otSalesOrderRetList) Then
+                    If (typeDetail = ENResponseType.rtSalesOrderQueryRs) And (type = ENObjectType.otSalesOrderRetList) Then
 
                         Dim txnRetList As ISalesOrderRetList
                         txnRetList = resp.Detail
@@ -443,9 +442,9 @@ skipItem:
                                                             If LookupLists.ProductList(False).Contains(QBUtil.GetSafeID(.ItemRef.ListID)) Then
                                                                 NewQBTxnProduct.ProductID = QBUtil.GetSafeID(CurrentLineItemRet.SalesOrderLineRet.ItemRef.ListID)
                                                                 Select Case CurrentLineItemRet.SalesOrderLineRet.ORRate.ortype
-                                                                    Case 0
+                                                                    Case ENORRate.orrRate
                                                                         NewQBTxnProduct.Price = QBUtil.GetSafeDouble(CurrentLineItemRet.SalesOrderLineRet.ORRate.Rate)
-                                                                    Case 1
+                                                                    Case ENORRate.orrRatePercent
                                                                         NewQBTxnProduct.Price = QBUtil.GetSafePercent(CurrentLineItemRet.SalesOrderLineRet.ORRate.RatePercent)
                                                                 End Select
                                                             Else
@@ -532,11 +531,11 @@ skipItem2:
             resp = QBUtil.GetQBResponse(0)
 
             If Not resp Is Nothing Then
-                Dim typeDetail As constants.ENResponseType
+                Dim typeDetail As ENResponseType
                 typeDetail = resp.Type.GetValue()
                 Dim type As ENObjectType
                 type = resp.Detail.Type.GetValue
-                If (typeDetail = constants.ENResponseType.rtSalesReceiptQueryRs) And (type = ENObjectType.otSalesReceiptRetList) Then
+                If (typeDetail = ENResponseType.rtSalesReceiptQueryRs) And (type = ENObjectType.otSalesReceiptRetList) Then
 
                     Dim txnRetList As ISalesReceiptRetList
                     txnRetList = resp.Detail
@@ -591,9 +590,9 @@ skipItem2:
                                                         If LookupLists.ProductList(False).Contains(.ItemRef.ListID.GetValue) Then
                                                             NewQBTxnProduct.ProductID = .ItemRef.ListID.GetValue
                                                             Select Case .ORRate.ortype
-                                                                Case 0
+                                                                Case ENORRate.orrRate
                                                                     NewQBTxnProduct.Price = .ORRate.Rate.GetValue
-                                                                Case 1
+                                                                Case ENORRate.orrRatePercent
                                                                     NewQBTxnProduct.Price = .ORRate.RatePercent.GetValue
                                                             End Select
                                                         Else
