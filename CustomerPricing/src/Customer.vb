@@ -747,31 +747,31 @@ End Sub
 ''' </summary>
 Private Sub UpdateLastPurchasedList()
 
-    For Each Blah As InvoiceItem In mInvoice.LineItems
+    For Each InvoiceLine As InvoiceItem In mInvoice.LineItems
 
 
         ' Compares the full TxnDate with the date part of the stored value, and the round trip
         ' through ToShortDateString stores the date with its time cut off. For example, stored
         ' 3 March and an invoice dated 5 March 10:30 gives 5 March at midnight; an earlier
         ' invoice leaves it unchanged.
-        If Me.Products.Contains(Blah.ItemID) AndAlso mInvoice.TxnDate > Me.Products.Item(Blah.ItemID).mLastPurchased.Date Then
-            Me.Products.Item(Blah.ItemID).SetLastPurchased(CDate(mInvoice.TxnDate.ToShortDateString))
+        If Me.Products.Contains(InvoiceLine.ItemID) AndAlso mInvoice.TxnDate > Me.Products.Item(InvoiceLine.ItemID).mLastPurchased.Date Then
+            Me.Products.Item(InvoiceLine.ItemID).SetLastPurchased(CDate(mInvoice.TxnDate.ToShortDateString))
         End If
     Next
 
     ' Same rule for sales order lines; when several documents share a product, the latest of
     ' their dates ends up stored.
-    For Each Blah2 As SalesOrderItem In mSalesOrder.LineItems
+    For Each OrderLine As SalesOrderItem In mSalesOrder.LineItems
 
-        If Me.Products.Contains(Blah2.ItemID) AndAlso mSalesOrder.TxnDate > Me.Products.Item(Blah2.ItemID).mLastPurchased.Date Then
-            Me.Products.Item(Blah2.ItemID).SetLastPurchased(CDate(mSalesOrder.TxnDate.ToShortDateString))
+        If Me.Products.Contains(OrderLine.ItemID) AndAlso mSalesOrder.TxnDate > Me.Products.Item(OrderLine.ItemID).mLastPurchased.Date Then
+            Me.Products.Item(OrderLine.ItemID).SetLastPurchased(CDate(mSalesOrder.TxnDate.ToShortDateString))
         End If
     Next
 
     ' Same rule again for sales receipt lines.
-    For Each Blah3 As SalesReceiptItem In mSalesReceipt.LineItems
-        If Me.Products.Contains(Blah3.ItemID) AndAlso mSalesReceipt.TxnDate > Me.Products.Item(Blah3.ItemID).mLastPurchased.Date Then
-            Me.Products.Item(Blah3.ItemID).SetLastPurchased(CDate(mSalesReceipt.TxnDate.ToShortDateString))
+    For Each ReceiptLine As SalesReceiptItem In mSalesReceipt.LineItems
+        If Me.Products.Contains(ReceiptLine.ItemID) AndAlso mSalesReceipt.TxnDate > Me.Products.Item(ReceiptLine.ItemID).mLastPurchased.Date Then
+            Me.Products.Item(ReceiptLine.ItemID).SetLastPurchased(CDate(mSalesReceipt.TxnDate.ToShortDateString))
         End If
     Next
 
@@ -805,21 +805,21 @@ Private Sub UpdateCustomerPricing()
     'For each product in the invoice, check if it exists in the customer Price List
     'If so SetPrice() of Price List Item to the price from the Invoice Line Item
     'If Not, Create a new Item in the Customer Price List, and add it to colection
-    For Each Blah As InvoiceItem In mInvoice.LineItems
+    For Each InvoiceLine As InvoiceItem In mInvoice.LineItems
 
 
         ' A product not in the price list gets an entry only when the amount differs from its
         ' general product list price: with a list price of 10, a line at 10 adds nothing,
         ' while a line at 9 adds an entry priced 9.
-        If Me.Products.Contains(Blah.ItemID) Then
+        If Me.Products.Contains(InvoiceLine.ItemID) Then
             ' An existing entry is only assigned when the charged amount differs from its
             ' stored price.
-            If Blah.Amount <> Me.Products.Item(Blah.ItemID).Price Then Me.Products.Item(Blah.ItemID).Price = Blah.Amount
-        ElseIf Blah.Amount <> LookupLists.ProductList(False).Item(Blah.ItemID).Price Then
+            If InvoiceLine.Amount <> Me.Products.Item(InvoiceLine.ItemID).Price Then Me.Products.Item(InvoiceLine.ItemID).Price = InvoiceLine.Amount
+        ElseIf InvoiceLine.Amount <> LookupLists.ProductList(False).Item(InvoiceLine.ItemID).Price Then
             'New Item for Customer Price List
             Dim CustomerProduct As CustomerProduct = CustomerProduct.NewCustomerProduct
-            CustomerProduct.ProductID = Blah.ItemID
-            CustomerProduct.Price = Blah.Amount
+            CustomerProduct.ProductID = InvoiceLine.ItemID
+            CustomerProduct.Price = InvoiceLine.Amount
             ' The new entry takes the document date, with its time removed, as its last
             ' purchase.
             CustomerProduct.SetLastPurchased(CDate(mInvoice.TxnDate.ToShortDateString))
@@ -832,17 +832,17 @@ Private Sub UpdateCustomerPricing()
     'For each product in the invoice, check if it exists in the customer Price List
     'If so SetPrice() of Price List Item to the price from the Sales Order Line Item
     'If Not, Create a new Item in the Customer Price List, and add it to colection
-    For Each Blah2 As SalesOrderItem In mSalesOrder.LineItems
+    For Each OrderLine As SalesOrderItem In mSalesOrder.LineItems
 
         ' Same update-or-add rule as the invoice loop, using the sales order's amounts and
         ' date.
-        If Me.Products.Contains(Blah2.ItemID) Then
-            If Blah2.Amount <> Me.Products.Item(Blah2.ItemID).Price Then Me.Products.Item(Blah2.ItemID).Price = Blah2.Amount
-        ElseIf Blah2.Amount <> LookupLists.ProductList(False).Item(Blah2.ItemID).Price Then
+        If Me.Products.Contains(OrderLine.ItemID) Then
+            If OrderLine.Amount <> Me.Products.Item(OrderLine.ItemID).Price Then Me.Products.Item(OrderLine.ItemID).Price = OrderLine.Amount
+        ElseIf OrderLine.Amount <> LookupLists.ProductList(False).Item(OrderLine.ItemID).Price Then
             'New Item for Customer Price List
             Dim CustomerProduct As CustomerProduct = CustomerProduct.NewCustomerProduct
-            CustomerProduct.ProductID = Blah2.ItemID
-            CustomerProduct.Price = Blah2.Amount
+            CustomerProduct.ProductID = OrderLine.ItemID
+            CustomerProduct.Price = OrderLine.Amount
             CustomerProduct.SetLastPurchased(CDate(mSalesOrder.TxnDate.ToShortDateString))
             Me.Products.DoAdd(CustomerProduct)
         End If
@@ -853,15 +853,15 @@ Private Sub UpdateCustomerPricing()
     'For each product in the invoice, check if it exists in the customer Price List
     'If so SetPrice() of Price List Item to the price from the Sales Receipt Line Item
     'If Not, Create a new Item in the Customer Price List, and add it to colection
-    For Each Blah3 As SalesReceiptItem In mSalesReceipt.LineItems
+    For Each ReceiptLine As SalesReceiptItem In mSalesReceipt.LineItems
         ' Same update-or-add rule, using the sales receipt's amounts and date.
-        If Me.Products.Contains(Blah3.ItemID) Then
-            If Blah3.Amount <> Me.Products.Item(Blah3.ItemID).Price Then Me.Products.Item(Blah3.ItemID).Price = Blah3.Amount
-        ElseIf Blah3.Amount <> LookupLists.ProductList(False).Item(Blah3.ItemID).Price Then
+        If Me.Products.Contains(ReceiptLine.ItemID) Then
+            If ReceiptLine.Amount <> Me.Products.Item(ReceiptLine.ItemID).Price Then Me.Products.Item(ReceiptLine.ItemID).Price = ReceiptLine.Amount
+        ElseIf ReceiptLine.Amount <> LookupLists.ProductList(False).Item(ReceiptLine.ItemID).Price Then
             'New Item for Customer Price List
             Dim CustomerProduct As CustomerProduct = CustomerProduct.NewCustomerProduct
-            CustomerProduct.ProductID = Blah3.ItemID
-            CustomerProduct.Price = Blah3.Amount
+            CustomerProduct.ProductID = ReceiptLine.ItemID
+            CustomerProduct.Price = ReceiptLine.Amount
             CustomerProduct.SetLastPurchased(CDate(mSalesReceipt.TxnDate.ToShortDateString))
             Me.Products.DoAdd(CustomerProduct)
         End If
