@@ -646,37 +646,37 @@ Public Class Invoice
 
 
         If TypeOf _Evt.Source Is InvoiceItem Then
-            Dim invoicetiem As InvoiceItem = CType(_Evt.Source, InvoiceItem)
+            Dim invoiceitem As InvoiceItem = CType(_Evt.Source, InvoiceItem)
             'Check if ItemID matches an item from Price List and if its different then add the item.
-            If _Evt.Name = "ItemID" And invoicetiem.ItemType <> Structures.ProductType.Subtotal Then
+            If _Evt.Name = "ItemID" And invoiceitem.ItemType <> Structures.ProductType.Subtotal Then
 
                 ' Looks up the customer's own price for the new ItemID; the item type always
                 ' comes from the product list, whether or not the customer has an entry.
                 Dim invpricelistitem As CustomerProduct = mCustomer.Products.Item(_Evt.Value)
-                invoicetiem.ItemType = CType(LookupLists.ProductList(False).Item(_Evt.Value).ProductType, Structures.ProductType)
+                invoiceitem.ItemType = LookupLists.ProductList(False).Item(_Evt.Value).ProductType
                 ' The customer's price is preferred over the product-list price, for example 8
                 ' instead of 10, while the description always comes from the product list;
                 ' because this Amount equals its source price, the Amount check below finds no
                 ' difference for it.
                 If Not invpricelistitem Is Nothing Then
-                    invoicetiem.Amount = invpricelistitem.Price
-                    invoicetiem.Description = LookupLists.ProductList(False).Item(_Evt.Value).Description
+                    invoiceitem.Amount = invpricelistitem.Price
+                    invoiceitem.Description = LookupLists.ProductList(False).Item(_Evt.Value).Description
                 Else
-                    invoicetiem.Amount = LookupLists.ProductList(False).Item(_Evt.Value).Price
-                    invoicetiem.Description = LookupLists.ProductList(False).Item(_Evt.Value).Description
+                    invoiceitem.Amount = LookupLists.ProductList(False).Item(_Evt.Value).Price
+                    invoiceitem.Description = LookupLists.ProductList(False).Item(_Evt.Value).Description
                 End If
             End If
 
             ' Subtotal lines are skipped, because their Amount is written by
             ' RecalculateSubtotal and not entered as a price.
-            If _Evt.Name = "Amount" And invoicetiem.ItemType <> Structures.ProductType.Subtotal Then
+            If _Evt.Name = "Amount" And invoiceitem.ItemType <> Structures.ProductType.Subtotal Then
 
                 Dim invpricelistitem As CustomerProduct
-                If mCustomer.Products.Contains(invoicetiem.ItemID) Then invpricelistitem = mCustomer.Products.Item(invoicetiem.ItemID)
+                If mCustomer.Products.Contains(invoiceitem.ItemID) Then invpricelistitem = mCustomer.Products.Item(invoiceitem.ItemID)
 
                 'Check if PriceList Item is different than Invoice item and if so add the item.
 
-                If (mCustomer.Products.Contains(invoicetiem.ItemID) = False OrElse invpricelistitem.Price = invoicetiem.Amount) AndAlso (mCustomer.Products.Contains(invoicetiem.ItemID) = True OrElse LookupLists.ProductList(False).Item(invoicetiem.ItemID).Price = invoicetiem.Amount) Then GoTo exit_if1
+                If (mCustomer.Products.Contains(invoiceitem.ItemID) = False OrElse invpricelistitem.Price = invoiceitem.Amount) AndAlso (mCustomer.Products.Contains(invoiceitem.ItemID) = True OrElse LookupLists.ProductList(False).Item(invoiceitem.ItemID).Price = invoiceitem.Amount) Then GoTo exit_if1
                 ' The GoTo above skips to the recalculation when the amount matches the
                 ' customer's price for an item on their list, or the product-list price for an
                 ' item that is not; with no customer entry and a list price of 10, an amount
@@ -697,12 +697,12 @@ Public Class Invoice
                     ' An existing customer entry gets its price updated in place; otherwise a
                     ' new entry is made with this amount and the invoice's TxnDate as its
                     ' last-purchased date.
-                    If mCustomer.Products.Contains(invoicetiem.ItemID) = True Then
-                        If invpricelistitem.Price <> invoicetiem.Amount Then invpricelistitem.Price = invoicetiem.Amount
+                    If mCustomer.Products.Contains(invoiceitem.ItemID) = True Then
+                        If invpricelistitem.Price <> invoiceitem.Amount Then invpricelistitem.Price = invoiceitem.Amount
                     Else
                         invpricelistitem = CustomerProduct.NewCustomerProduct()
-                        invpricelistitem.ProductID = invoicetiem.ItemID
-                        invpricelistitem.Price = invoicetiem.Amount
+                        invpricelistitem.ProductID = invoiceitem.ItemID
+                        invpricelistitem.Price = invoiceitem.Amount
                         invpricelistitem.SetLastPurchased(Me.TxnDate.ToShortDateString)
                         mCustomer.Products.DoAdd(invpricelistitem)
                     End If
@@ -711,7 +711,7 @@ Public Class Invoice
 exit_if1:
             ' Runs after any price change above, so the subtotals see the line's final Amount
             ' before the new Total is announced.
-            RecalculateSubtotal(invoicetiem)
+            RecalculateSubtotal(invoiceitem)
             NotifyEvent("Total", Total)
         End If
 

@@ -717,7 +717,7 @@ Public Class SalesReceipt
             If e.Name = "ItemID" And Not receiptItem.ItemType = Structures.ProductType.Subtotal Then
                 'Autofill description and price
                 Dim product As CustomerProduct = mCustomer.Products(e.Value)
-                receiptItem.ItemType = CType(LookupLists.ProductList(False)(e.Value).ProductType, Structures.ProductType)
+                receiptItem.ItemType = LookupLists.ProductList(False)(e.Value).ProductType
                 If Not product Is Nothing Then
                     receiptItem.Amount = product.Price
                     receiptItem.Description = CStr(LookupLists.ProductList(False)(e.Value).Description)
@@ -794,7 +794,7 @@ End Class
 
 #End Region
 
-#Region " Sales Receipt Items "
+#Region " Sales Order Items "
 
 ''' <summary>
 ''' Collection of SalesOrderItem that lets data binding add, edit, remove and sort rows, and passes
@@ -1309,7 +1309,7 @@ Public Class SalesOrder
             Dim orderItem As SalesOrderItem = CType(e.Source, SalesOrderItem)
             If e.Name = "ItemID" And orderItem.ItemType <> Structures.ProductType.Subtotal Then
                 Dim product As CustomerProduct = mCustomer.Products.Item(e.Value)
-                orderItem.ItemType = CType(LookupLists.ProductList(False).Item(e.Value).ProductType, Structures.ProductType)
+                orderItem.ItemType = LookupLists.ProductList(False).Item(e.Value).ProductType
                 If Not product Is Nothing Then
                     orderItem.Amount = product.Price
                 Else
