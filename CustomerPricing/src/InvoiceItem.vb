@@ -39,11 +39,11 @@ Imports Observer
 
     Public Property ItemID() As String
         Get
-            Return mItemId
+            Return mItemID
         End Get
         Set(ByVal Value As String)
             ' Check if is different and not = "" Newly Created Row
-            If Value <> mItemId AndAlso Value > "" Then
+            If Value <> mItemID AndAlso Value > "" Then
                 ' Any non-empty string compares greater than "", so once an ID is set it can
                 ' never be cleared back to blank; Invoice.Update skips lines whose ID was
                 ' never set.
@@ -108,7 +108,7 @@ Imports Observer
     ' Override because IndexOf or Contains will fail for "Items" without it
     Overrides Function ToString() As String
         ' Always try toString to use more meaningful descriptor
-        Return mItemId & " - " & mItemOrder.ToString
+        Return mItemID & " - " & mItemOrder.ToString
     End Function
 
 
@@ -152,10 +152,10 @@ Imports Observer
     ''' MarkAsChild runs before anything else, so CSLA treats the line as owned by its
     ''' collection and not as an object saved on its own.
     ''' </summary>
-    Private Sub New(ByVal ItemORder As Integer)
+    Private Sub New(ByVal ItemOrder As Integer)
         ' Ensure that all child objects know they are children.
         MarkAsChild()
-        mItemOrder = ItemORder
+        mItemOrder = ItemOrder
     End Sub
     <Serializable()> Private Class Criteria
     End Class

@@ -145,9 +145,9 @@ Imports CustomerPricing.Structures
    ''' <summary>
    ''' Stores the order number and marks the line as a child saved through its collection.
    ''' </summary>
-   Private Sub New(ByVal ItemORder As Integer)
+   Private Sub New(ByVal ItemOrder As Integer)
       MarkAsChild()
-      mItemOrder = ItemORder
+      mItemOrder = ItemOrder
 	End Sub
 #End Region
 
