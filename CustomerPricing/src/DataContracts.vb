@@ -122,10 +122,10 @@ Imports QBFC4Lib
     End Function
 
     Friend Shared Function GetCustomerProduct(ByVal dr As IDataReader) As CustomerProduct
-        Dim DataContract As New CustomerProduct()
+        Dim Product As New CustomerProduct()
         ' The reader is cast to SafeDataReader, so callers must pass one or the cast throws.
-        DataContract.Fetch(CType(dr, CSLA.Data.SafeDataReader))
-        Return DataContract
+        Product.Fetch(CType(dr, CSLA.Data.SafeDataReader))
+        Return Product
     End Function
 
     <Serializable()> _
@@ -396,19 +396,19 @@ Public Class CustomerList : Inherits CSLA.ActiveReadOnlyCollectionBase
                     Dim I As Short
                     For I = 0 To len - 1
                         ' get the return object
-                        Dim [ret] As ICustomerRet = lst.GetAt(I)
-                        Dim tmpCallerList As CustomerPricing.Structures.CustomerInfo
+                        Dim ret As ICustomerRet = lst.GetAt(I)
+                        Dim CustomerInfo As CustomerPricing.Structures.CustomerInfo
                         ' Entries with no FullName or ListID are skipped, so every
                         ' CustomerInfo added has both filled.
-                        If ((Not [ret] Is Nothing) And _
-                           (Not [ret].FullName Is Nothing) And _
-                           (Not [ret].ListID Is Nothing)) Then
-                            tmpCallerList.ID = [ret].ListID.GetValue
-                            tmpCallerList.FullName = [ret].FullName.GetValue
+                        If ((Not ret Is Nothing) And _
+                           (Not ret.FullName Is Nothing) And _
+                           (Not ret.ListID Is Nothing)) Then
+                            CustomerInfo.ID = ret.ListID.GetValue
+                            CustomerInfo.FullName = ret.FullName.GetValue
                             ' The read-only base rejects changes while Locked, so the lock is
                             ' lifted only for the single Add and then set again.
                             Me.Locked = False
-                            MyBase.List.Add(tmpCallerList)
+                            MyBase.List.Add(CustomerInfo)
                             Me.Locked = True
                         End If
                     Next I
