@@ -56,7 +56,7 @@ Public Class DataUtil
         ' DstCatalog changes the data file.
         Dim tmpConnection As New ADODB.Connection
         Dim tmpDOConnection As New ADODB.Connection
-        Dim Key As Key, Cmind As ADODB.Command, dstcommnd2 As ADODB.Command
+        Dim Key As Key, ViewCommand As ADODB.Command, ProcCommand As ADODB.Command
 
         Dim NewTbls As ArrayList
         Dim NewView As ADOX.View
@@ -65,7 +65,7 @@ Public Class DataUtil
         Dim tmpStoredProcedures As ArrayList
         Dim DstCatalog As New ADOX.Catalog
         Dim SrcCatalog As New ADOX.Catalog
-        Dim DstTmpTbl As ADOX.Column, SrcTbl As ADOX.Table
+        Dim SrcColumn As ADOX.Column, SrcTbl As ADOX.Table
         Dim ProcName As String, ViewName As String
         Dim tmpColumnFound As Boolean
         Dim NewTableFound As Boolean
@@ -134,9 +134,9 @@ Public Class DataUtil
             NewView = Nothing
             For Each NewView In SrcCatalog.Views
 
-                Cmind = New ADODB.Command
-                Cmind.CommandText = NewView.Command.CommandText
-                DstCatalog.Views.Append(NewView.Name, Cmind)
+                ViewCommand = New ADODB.Command
+                ViewCommand.CommandText = NewView.Command.CommandText
+                DstCatalog.Views.Append(NewView.Name, ViewCommand)
             Next
 
             'Update Stored Procedures
@@ -152,9 +152,9 @@ Public Class DataUtil
 
             NewProcedure = Nothing
             For Each NewProcedure In SrcCatalog.Procedures
-                dstcommnd2 = New ADODB.Command
-                dstcommnd2.CommandText = NewProcedure.Command.CommandText
-                DstCatalog.Procedures.Append(NewProcedure.Name, dstcommnd2)
+                ProcCommand = New ADODB.Command
+                ProcCommand.CommandText = NewProcedure.Command.CommandText
+                DstCatalog.Procedures.Append(NewProcedure.Name, ProcCommand)
             Next
 
             If NewTbls.Count > 0 Then
@@ -171,23 +171,23 @@ Public Class DataUtil
                     NewTbl.Name = SrcTbl.Name
 
                     For cid As Integer = 0 To SrcTbl.Columns.Count - 1
-                        DstTmpTbl = SrcTbl.Columns.Item(cid)
+                        SrcColumn = SrcTbl.Columns.Item(cid)
 
                         Dim Newcol As Column
                         Newcol = New Column
                         With Newcol
-                            .Name = DstTmpTbl.Name
-                            .DefinedSize = DstTmpTbl.DefinedSize
-                            .NumericScale = DstTmpTbl.NumericScale
-                            .Precision = DstTmpTbl.Precision
-                            .Type = DstTmpTbl.Type
+                            .Name = SrcColumn.Name
+                            .DefinedSize = SrcColumn.DefinedSize
+                            .NumericScale = SrcColumn.NumericScale
+                            .Precision = SrcColumn.Precision
+                            .Type = SrcColumn.Type
                             ' ParentCatalog is set before AutoIncrement, Seed and Increment
                             ' are touched, because ADOX exposes these provider-specific
                             ' properties only once the column is tied to a catalog.
                             .ParentCatalog = DstCatalog
-                            .Properties("AutoIncrement").Value = DstTmpTbl.Properties("AutoIncrement").Value
-                            .Properties("Seed").Value = DstTmpTbl.Properties("Seed").Value
-                            .Properties("Increment").Value = DstTmpTbl.Properties("Increment").Value
+                            .Properties("AutoIncrement").Value = SrcColumn.Properties("AutoIncrement").Value
+                            .Properties("Seed").Value = SrcColumn.Properties("Seed").Value
+                            .Properties("Increment").Value = SrcColumn.Properties("Increment").Value
                         End With
                         NewTbl.Columns.Append(Newcol)
                     Next
@@ -203,10 +203,10 @@ Public Class DataUtil
                         newKey.Type = Key.Type
                         newKey.RelatedTable = Key.RelatedTable
 
-                        For Each DstColumn As ADOX.Column In Key.Columns
-                            colName = DstColumn.Name
+                        For Each KeyColumn As ADOX.Column In Key.Columns
+                            colName = KeyColumn.Name
                             newKey.Columns.Append(colName)
-                            newKey.Columns(colName).RelatedColumn = DstColumn.RelatedColumn
+                            newKey.Columns(colName).RelatedColumn = KeyColumn.RelatedColumn
                         Next
 
 
