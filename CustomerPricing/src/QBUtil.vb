@@ -72,9 +72,7 @@ Public Module QBUtil
     End Function
 
     Public Function GetQBFileLocation()
-        Dim path As String
-        path = AppSettingsManager.GetManager.GetValue("QBFileLocation")
-        Return path
+        Return AppSettingsManager.GetManager.GetValue("QBFileLocation")
     End Function
 
     ''' <summary>
