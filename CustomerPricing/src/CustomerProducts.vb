@@ -226,11 +226,8 @@ Public Class CustomerProducts
                 ' detail object type confirm invoices. Any other reply is skipped silently.
                 If (typeDetail = ENResponseType.rtInvoiceQueryRs) And (type = ENObjectType.otInvoiceRetList) Then
 
-                    Dim txnRetList As IInvoiceRetList
-                    txnRetList = resp.Detail
-
                     Dim CurrentInvoiceList As IInvoiceRetList
-                    CurrentInvoiceList = txnRetList
+                    CurrentInvoiceList = resp.Detail
                     For ResponseItem = 0 To CurrentInvoiceList.Count - 1
                         CurrentInvoice = CurrentInvoiceList.GetAt(ResponseItem)
 
@@ -402,11 +399,8 @@ skipItem:
                     type = resp.Detail.Type.GetValue
                     If (typeDetail = ENResponseType.rtSalesOrderQueryRs) And (type = ENObjectType.otSalesOrderRetList) Then
 
-                        Dim txnRetList As ISalesOrderRetList
-                        txnRetList = resp.Detail
-
                         Dim CurrentSalesOrderList As ISalesOrderRetList
-                        CurrentSalesOrderList = txnRetList
+                        CurrentSalesOrderList = resp.Detail
                         For ResponseItem = 0 To CurrentSalesOrderList.Count - 1
                             CurrentSalesOrder = CurrentSalesOrderList.GetAt(ResponseItem)
 
@@ -537,9 +531,6 @@ skipItem2:
                 type = resp.Detail.Type.GetValue
                 If (typeDetail = ENResponseType.rtSalesReceiptQueryRs) And (type = ENObjectType.otSalesReceiptRetList) Then
 
-                    Dim txnRetList As ISalesReceiptRetList
-                    txnRetList = resp.Detail
-
                     Dim ResponseItem As Integer
                     Dim LineItemRetCounter As Integer
                     Dim CurrentLineItemRet As IORSalesReceiptLineRet
@@ -547,7 +538,7 @@ skipItem2:
 
 
                     Dim CurrentSalesReceiptList As ISalesReceiptRetList
-                    CurrentSalesReceiptList = txnRetList
+                    CurrentSalesReceiptList = resp.Detail
                     For ResponseItem = 0 To CurrentSalesReceiptList.Count - 1
 
                         CurrentSalesReceipt = CurrentSalesReceiptList.GetAt(ResponseItem)
