@@ -410,8 +410,8 @@ Public Class AppSettingsManager
    Private Function _GetValues(ByVal aKey As String) As String()
       Dim node As XmlElement = appSettingsElement.SelectSingleNode("add[@key='" & aKey & "']")
       If Not node Is Nothing Then
-         Dim strArray() As Char = {","c}
-         Return node.GetAttribute("value").Split(strArray)
+         Dim separators() As Char = {","c}
+         Return node.GetAttribute("value").Split(separators)
       End If
    End Function
 
