@@ -2,7 +2,6 @@ Imports CSLA.Data
 Imports System.Data.SqlClient
 Imports System.Data
 Imports QBFC4Lib
-Imports constants = QBFC4Lib
 Imports CSLA
 
 
@@ -190,7 +189,7 @@ Public Class CustomerProducts
         ' A session is opened only if none is running, but the Finally block ends it in every
         ' case, so a session the caller had open does not survive this call.
         If QBUtil.SessionBegun = False Then
-            QBUtil.OpenConnectionBeginSession(2, 1)
+            QBUtil.OpenConnectionBeginSession(ENConnectionType.ctLocalQBDLaunchUI, ENOpenMode.omMultiUser)
         End If
         ' Starts an empty request set, so the invoice query appended next is the only request and
         ' its reply is response 0.
@@ -219,19 +218,16 @@ Public Class CustomerProducts
                 Dim CurrentInvoice As IInvoiceRet
                 Dim ResponseItem As Integer
 
-                Dim typeDetail As constants.ENResponseType
+                Dim typeDetail As ENResponseType
                 typeDetail = resp.Type.GetValue()
                 Dim type As ENObjectType
                 type = resp.Detail.Type.GetValue
                 ' Detail is cast to an invoice list only after both the response type and the
                 ' detail object type confirm invoices. Any other reply is skipped silently.
-                If (typeDetail = constants.ENResponseType.rtInvoiceQueryRs) And (type = ENObjectType.otInvoiceRetList) Then
-
-                    Dim txnRetList As IInvoiceRetList
-                    txnRetList = resp.Detail
+                If (typeDetail = ENResponseType.rtInvoiceQueryRs) And (type = ENObjectType.otInvoiceRetList) Then
 
                     Dim CurrentInvoiceList As IInvoiceRetList
-                    CurrentInvoiceList = txnRetList
+                    CurrentInvoiceList = resp.Detail
                     For ResponseItem = 0 To CurrentInvoiceList.Count - 1
                         CurrentInvoice = CurrentInvoiceList.GetAt(ResponseItem)
 
@@ -278,9 +274,9 @@ Public Class CustomerProducts
                                                             ' Price with nothing to tell them apart. Any other
                                                             ' ortype leaves Price at its initial zero.
                                                             Select Case CurrentLineItemRet.InvoiceLineRet.ORRate.ortype
-                                                                Case 0
+                                                                Case ENORRate.orrRate
                                                                     NewQBTxnProduct.Price = QBUtil.GetSafeDouble(CurrentLineItemRet.InvoiceLineRet.ORRate.Rate)
-                                                                Case 1
+                                                                Case ENORRate.orrRatePercent
                                                                     NewQBTxnProduct.Price = QBUtil.GetSafePercent(CurrentLineItemRet.InvoiceLineRet.ORRate.RatePercent)
                                                             End Select
                                                         Else
@@ -397,17 +393,14 @@ skipItem:
                 resp = QBUtil.GetQBResponse(0)
 
                 If Not resp Is Nothing Then
-                    Dim typeDetail As constants.ENResponseType
+                    Dim typeDetail As ENResponseType
                     typeDetail = resp.Type.GetValue()
                     Dim type As ENObjectType
                     type = resp.Detail.Type.GetValue
-                    If (typeDetail = constants.ENResponseType.rtSalesOrderQueryRs) And (type = ENObjectType.otSalesOrderRetList) Then
-
-                        Dim txnRetList As ISalesOrderRetList
-                        txnRetList = resp.Detail
+                    If (typeDetail = ENResponseType.rtSalesOrderQueryRs) And (type = ENObjectType.otSalesOrderRetList) Then
 
                         Dim CurrentSalesOrderList As ISalesOrderRetList
-                        CurrentSalesOrderList = txnRetList
+                        CurrentSalesOrderList = resp.Detail
                         For ResponseItem = 0 To CurrentSalesOrderList.Count - 1
                             CurrentSalesOrder = CurrentSalesOrderList.GetAt(ResponseItem)
 
@@ -443,9 +436,9 @@ skipItem:
                                                             If LookupLists.ProductList(False).Contains(QBUtil.GetSafeID(.ItemRef.ListID)) Then
                                                                 NewQBTxnProduct.ProductID = QBUtil.GetSafeID(CurrentLineItemRet.SalesOrderLineRet.ItemRef.ListID)
                                                                 Select Case CurrentLineItemRet.SalesOrderLineRet.ORRate.ortype
-                                                                    Case 0
+                                                                    Case ENORRate.orrRate
                                                                         NewQBTxnProduct.Price = QBUtil.GetSafeDouble(CurrentLineItemRet.SalesOrderLineRet.ORRate.Rate)
-                                                                    Case 1
+                                                                    Case ENORRate.orrRatePercent
                                                                         NewQBTxnProduct.Price = QBUtil.GetSafePercent(CurrentLineItemRet.SalesOrderLineRet.ORRate.RatePercent)
                                                                 End Select
                                                             Else
@@ -532,14 +525,11 @@ skipItem2:
             resp = QBUtil.GetQBResponse(0)
 
             If Not resp Is Nothing Then
-                Dim typeDetail As constants.ENResponseType
+                Dim typeDetail As ENResponseType
                 typeDetail = resp.Type.GetValue()
                 Dim type As ENObjectType
                 type = resp.Detail.Type.GetValue
-                If (typeDetail = constants.ENResponseType.rtSalesReceiptQueryRs) And (type = ENObjectType.otSalesReceiptRetList) Then
-
-                    Dim txnRetList As ISalesReceiptRetList
-                    txnRetList = resp.Detail
+                If (typeDetail = ENResponseType.rtSalesReceiptQueryRs) And (type = ENObjectType.otSalesReceiptRetList) Then
 
                     Dim ResponseItem As Integer
                     Dim LineItemRetCounter As Integer
@@ -548,7 +538,7 @@ skipItem2:
 
 
                     Dim CurrentSalesReceiptList As ISalesReceiptRetList
-                    CurrentSalesReceiptList = txnRetList
+                    CurrentSalesReceiptList = resp.Detail
                     For ResponseItem = 0 To CurrentSalesReceiptList.Count - 1
 
                         CurrentSalesReceipt = CurrentSalesReceiptList.GetAt(ResponseItem)
@@ -591,9 +581,9 @@ skipItem2:
                                                         If LookupLists.ProductList(False).Contains(.ItemRef.ListID.GetValue) Then
                                                             NewQBTxnProduct.ProductID = .ItemRef.ListID.GetValue
                                                             Select Case .ORRate.ortype
-                                                                Case 0
+                                                                Case ENORRate.orrRate
                                                                     NewQBTxnProduct.Price = .ORRate.Rate.GetValue
-                                                                Case 1
+                                                                Case ENORRate.orrRatePercent
                                                                     NewQBTxnProduct.Price = .ORRate.RatePercent.GetValue
                                                             End Select
                                                         Else
