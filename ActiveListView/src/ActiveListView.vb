@@ -51,7 +51,7 @@ Public Class ActiveListView
 
     ''' <summary>
     ''' Its Invalidate event fires on every insert, removal, replacement or clear, and each one
-    ''' rebinds through mItems_Invalidate.
+    ''' rebinds through mColumns_Invalidate.
     ''' </summary>
     Private WithEvents mColumns As DataColumnHeaderCollection = New DataColumnHeaderCollection
     Private WithEvents mDataItems As DataItemCollection = New DataItemCollection
@@ -235,9 +235,9 @@ Public Class ActiveListView
         End Get
     End Property
 
-    ' private sub: Items_Invalidate
+    ' private sub: mColumns_Invalidate
     '
-    Private Sub mItems_Invalidate() Handles mColumns.Invalidate
+    Private Sub mColumns_Invalidate() Handles mColumns.Invalidate
         ' Any header change forces a full header rebuild and rebind, so adding n columns one at a
         ' time binds n times.
         mFieldsChanged = True
