@@ -76,7 +76,7 @@ Public Class CheckBoxConnector
             Beep()
             ' Restore last known good value
             mCheckBox.Checked = CallByName(mPropertyOwner, mPropertyName, CallType.Get)
-            Observer.EventChannels.Publish(New Observer.ChannelEvent(CType(Me, Observer.IPublisher), "Log", "Exception", e))
+            Observer.EventChannels.Publish(New Observer.ChannelEvent(Me, "Log", "Exception", e))
         End Try
         mInEvent = False
     End Sub

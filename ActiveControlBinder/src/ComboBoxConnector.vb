@@ -101,7 +101,7 @@ Public Class ComboBoxConnector
             ' A failure, including a Nothing SelectedItem while extras exist, beeps and publishes
             ' the exception on the "Log" channel.
             Beep()
-            Observer.EventChannels.Publish(New Observer.ChannelEvent(CType(Me, Observer.IPublisher), "Log", "Exception", e))
+            Observer.EventChannels.Publish(New Observer.ChannelEvent(Me, "Log", "Exception", e))
         End Try
         mInEvent = False
     End Sub
