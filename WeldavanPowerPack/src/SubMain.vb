@@ -107,7 +107,7 @@ Module SubMain
             ' While this flag is set, RefreshLists returns immediately, so it is cleared before
             ' that call.
             Refreshing = True
-            QBUtil.OpenConnectionBeginSession(2, 1)
+            QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
             QBVersionSupported = QBUtil.VersionSupported()
             QBUtil.EndSessionCloseConnection()
             Refreshing = False

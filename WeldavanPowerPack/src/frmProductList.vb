@@ -23,7 +23,7 @@ Public Class frmProductList
         Try
             ' A failed connection only shows a message and loading continues, so the customer list
             ' still appears.
-            QBUtil.OpenConnectionBeginSession(2, 1)
+            QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error connecting to QB")
         End Try

@@ -41,7 +41,7 @@ Public Class frmSalesOrder
         'Open the QB connection and session
         Try
             ' If the session cannot be opened, the error is shown and the form is closed.
-            CustomerPricing.QBUtil.OpenConnectionBeginSession(2, 1)
+            CustomerPricing.QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error connecting to QB")
             Me.Close()

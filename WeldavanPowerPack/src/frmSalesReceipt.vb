@@ -34,7 +34,7 @@ Public Class frmSalesReceipt
 
 
         Try
-            CustomerPricing.QBUtil.OpenConnectionBeginSession(2, 1)
+            CustomerPricing.QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
 
 
         Catch ex As Exception
