@@ -43,10 +43,10 @@ Public Class frmProductList
             ' drop-down; products with an empty ID are left out.
             ug.DisplayLayout.ValueLists.Add("Products")
             With ug.DisplayLayout.ValueLists("Products").ValueListItems
-                Dim mProduct As Structures.ProductInfo
-                For Each mProduct In mProductList
-                    If mProduct.ProductID <> "" Then
-                        .Add(mProduct.ProductID, mProduct.FullName)
+                Dim product As Structures.ProductInfo
+                For Each product In mProductList
+                    If product.ProductID <> "" Then
+                        .Add(product.ProductID, product.FullName)
                     End If
                 Next
 
@@ -151,7 +151,7 @@ Public Class frmProductList
     Private Sub ug_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles ug.Enter
         UltraGridHelper.activateFirstCell(ug, True)
     End Sub
-    Private Sub ugAddreddList_InitializeLayout(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.InitializeLayoutEventArgs) Handles ugAddressList.InitializeLayout
+    Private Sub ugAddressList_InitializeLayout(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.InitializeLayoutEventArgs) Handles ugAddressList.InitializeLayout
         e.Layout.Override.HeaderClickAction = Infragistics.Win.UltraWinGrid.HeaderClickAction.SortMulti
     End Sub
 

@@ -36,7 +36,7 @@ Public Class frmSalesOrder
     ''' The customer ValueChanged handler is attached only at the end, so setting the DataSource and
     ''' clearing the text here does not start loading a customer.
     ''' </summary>
-    Private Sub frmInvoice_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmSalesOrder_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         'Open the QB connection and session
         Try
@@ -354,17 +354,17 @@ Public Class frmSalesOrder
         'This routine will show the list of shipping addresses
         If mCustomer Is Nothing Then Exit Sub
 
-        Dim mDialog As New frmShippingAddressSelect
-        mDialog.Customer = mCustomer
+        Dim frm As New frmShippingAddressSelect
+        frm.Customer = mCustomer
 
-        mDialog.ShowDialog(Me)
-        mDialog.Dispose()
+        frm.ShowDialog(Me)
+        frm.Dispose()
 
         ' Address remains Nothing when the dialog closes without a selection, and then the order
         ' is left unchanged.
-        If mDialog.Address IsNot Nothing Then
+        If frm.Address IsNot Nothing Then
             'Set the shipping address
-            With mDialog.Address
+            With frm.Address
                 mSalesOrder.SAddress1 = .Address1
                 mSalesOrder.SAddress2 = .Address2
                 mSalesOrder.SAddress3 = .Address3
@@ -433,8 +433,8 @@ Public Class frmSalesOrder
     ''' </summary>
     Private Sub btnSetupCustomer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSetupCustomer.Click
         If cboCustomerList.Value IsNot Nothing Then
-            Dim ml As frmProductList = frmProductList.LoadForm(False, Nothing)
-            ml.SelectCustomer(CStr(cboCustomerList.Value))
+            Dim frm As frmProductList = frmProductList.LoadForm(False, Nothing)
+            frm.SelectCustomer(CStr(cboCustomerList.Value))
         End If
     End Sub
 
