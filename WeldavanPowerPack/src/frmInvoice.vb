@@ -126,8 +126,7 @@ Public Class frmInvoice
 
             mBinderManager = New ActiveControlBinder.BinderManager(New ErrorProvider)
             With mBinderManager
-                Dim b As ActiveControlBinder.ControlBinder = .Add(mInvoice, True, Nothing)
-                With b
+                With .Add(mInvoice, True, Nothing)
                     ' Both save buttons follow the invoice's IsValid and IsSavable properties
                     ' rather than being set by hand.
                     .Add(Me.btnSave, "Enabled", "IsValid", "IsSavable")
