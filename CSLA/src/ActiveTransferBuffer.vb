@@ -61,7 +61,6 @@ Public Class ActiveTransferBuffer
 		End Get
 		Set(ByVal Value As Boolean)
 			If mEnabled <> Value Then
-				Dim test As String = IIf(ApplicationContext.GlobalContext.Count > 0, String.Empty, String.Empty)
 				mEnabled = Value
 			End If
 		End Set
