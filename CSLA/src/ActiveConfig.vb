@@ -110,11 +110,6 @@ Public Class ActiveConfig
         Dim CnstKey As String = ""
         Dim CnstValue As String = ""
 
-        DBString = ""
-        CnstTable = ""
-        CnstKey = ""
-        CnstValue = ""
-
         mItems.Clear()
         Dim settings As Collections.Specialized.NameValueCollection
         settings = System.Configuration.ConfigurationSettings.AppSettings
