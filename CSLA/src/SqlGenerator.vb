@@ -48,11 +48,11 @@ Public Class SqlGenerator
                             Dim prop As PropertyInfo
                             For Each prop In objType.GetProperties(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance)
                                 If prop.Name = "DBTable" Then
-                                    Return CStr(IIf(fldDBAttr.TableOwner = "", "", fldDBAttr.TableOwner & ".")).ToString() & prop.GetValue(obj, Nothing).ToString()
+                                    Return CStr(IIf(fldDBAttr.TableOwner = "", "", fldDBAttr.TableOwner & ".")) & prop.GetValue(obj, Nothing).ToString()
                                 End If
                             Next
                         Else
-                            Return CStr(IIf(fldDBAttr.TableOwner = "", "", fldDBAttr.TableOwner & ".")).ToString() & fldDBAttr.TableName
+                            Return CStr(IIf(fldDBAttr.TableOwner = "", "", fldDBAttr.TableOwner & ".")) & fldDBAttr.TableName
                         End If
 
                     Next
