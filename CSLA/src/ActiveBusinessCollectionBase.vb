@@ -183,10 +183,9 @@ Public Class ActiveBusinessCollectionBase
 
     MyBase.OnListChanged(e)
 
-    ' Uses the literal name "IsDirty" and fires on every list change, including resets and item
-    ' changes.
+    ' Fires IsDirty on every list change, including resets and item changes.
     If mFireIsDirtyOnListChanged Then
-      NotifyEvent("IsDirty", IsDirty)
+      NotifyEvent(BusinessEvents.IsDirty, IsDirty)
     End If
 
   End Sub

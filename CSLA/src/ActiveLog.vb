@@ -128,7 +128,7 @@ Public Class ActiveLog
     ' and a full refresh.
     MyBase.OnListChanged(New System.ComponentModel.ListChangedEventArgs(ComponentModel.ListChangedType.ItemAdded, i))
     mNextID = mNextID + 1
-    NotifyEvent("IsDirty", True)
+    NotifyEvent(BusinessEvents.IsDirty, True)
     MyBase.OnListChanged(New System.ComponentModel.ListChangedEventArgs(ComponentModel.ListChangedType.Reset, 0))
   End Sub
 
