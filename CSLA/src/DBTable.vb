@@ -50,11 +50,8 @@ Public Class DBColumn
   Protected mColumnType As System.Data.DbType = Nothing
   Protected mNullable As Boolean = False
 
-  ''' <summary>
-  ''' The parameter shares the field's name, so Me is needed to reach the field.
-  ''' </summary>
-  Public Sub New(ByVal mColumnName As String, ByVal ColumnType As System.Data.DbType, ByVal Nullable As Boolean)
-    Me.mColumnName = mColumnName
+  Public Sub New(ByVal ColumnName As String, ByVal ColumnType As System.Data.DbType, ByVal Nullable As Boolean)
+    Me.mColumnName = ColumnName
     Me.mColumnType = ColumnType
     Me.mNullable = Nullable
   End Sub
@@ -154,8 +151,8 @@ Public Class DBPrimaryKeyField
   Protected mColumnName As String = ""
   Protected mColumnType As System.Data.DbType = Nothing
 
-  Public Sub New(ByVal mColumnName As String, ByVal ColumnType As System.Data.DbType)
-    Me.mColumnName = mColumnName
+  Public Sub New(ByVal ColumnName As String, ByVal ColumnType As System.Data.DbType)
+    Me.mColumnName = ColumnName
     Me.mColumnType = ColumnType
   End Sub
 
