@@ -7,9 +7,9 @@ Friend Class ReverseIterator
 
   Private mItems As New Collections.ArrayList
 
-  Public Sub New(ByVal collection_ As Collections.IEnumerable)
+  Public Sub New(ByVal Source As Collections.IEnumerable)
     Dim o As Object
-    For Each o In collection_
+    For Each o In Source
       ' Inserting each item at the front reverses the order, at a cost that grows with the square
       ' of the item count.
       mItems.Insert(0, o)
@@ -34,8 +34,8 @@ Public Class SortParm
   Public Sub New()
   End Sub
 
-  Public Sub New(ByVal prop_ As String, ByVal dir_ As ComponentModel.ListSortDirection)
-    Prop = prop_
-    Dir = dir_
+  Public Sub New(ByVal Prop As String, ByVal Dir As ComponentModel.ListSortDirection)
+    Me.Prop = Prop
+    Me.Dir = Dir
   End Sub
 End Class
