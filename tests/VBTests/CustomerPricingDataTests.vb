@@ -17,7 +17,7 @@ Public Class CustomerPricingDataTests
     <Fact>
     Public Sub DatabaseVersionCopiesTemplateBesideCompanyFile()
         Dim file As String = TestCompany.Open()
-        QBUtil.OpenConnectionBeginSession(2, 1)
+        QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
         Assert.Equal("1.0", DataUtil.GetDatabaseVersion())
         Assert.True(IO.File.Exists(Path.ChangeExtension(file, ".mdb")))
     End Sub
@@ -31,7 +31,7 @@ Public Class CustomerPricingDataTests
             "CREATE VIEW OldView AS SELECT * FROM CustomerProducts;" &
             "CREATE TABLE _Procedures (Name TEXT(64) NOT NULL PRIMARY KEY COLLATE NOCASE, CommandText TEXT NOT NULL);" &
             "INSERT INTO _Procedures VALUES ('GetCustomerProducts', 'SELECT 1'), ('OldQuery', 'SELECT 2');")
-        QBUtil.OpenConnectionBeginSession(2, 1)
+        QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
 
         Assert.Equal("1.0", DataUtil.GetDatabaseVersion())
 
@@ -55,7 +55,7 @@ Public Class CustomerPricingDataTests
         Sql(template, "CREATE TABLE PriceNotes (ID INTEGER PRIMARY KEY AUTOINCREMENT, ProductRef INTEGER REFERENCES CustomerProducts (ID));" &
             "CREATE VIEW PriceView AS SELECT ProductID FROM CustomerProducts;")
         Try
-            QBUtil.OpenConnectionBeginSession(2, 1)
+            QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
             Assert.Equal("1.0", DataUtil.GetDatabaseVersion())
         Finally
             Sql(template, "DROP VIEW PriceView; DROP TABLE PriceNotes;")

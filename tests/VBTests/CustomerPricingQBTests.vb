@@ -38,7 +38,7 @@ Public Class CustomerPricingQBTests
     <Fact>
     Public Sub SessionReportsHighestVersionAndSavesCompanyFileLocation()
         Dim file As String = TestCompany.Open("1.0 3.0 2.1")
-        QBUtil.OpenConnectionBeginSession(2, 1)
+        QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
         Assert.Equal(3.0, QBUtil.VersionSupported())
         Assert.Equal("10 0", QBUtil.GetMajorVersion(10.0) & " " & QBUtil.GetMinorVersion(10.0))
         Assert.Equal(file, QBUtil.GetQBFileLocation())
@@ -57,11 +57,11 @@ Public Class CustomerPricingQBTests
             End Sub
         AddHandler QBUtil.QBErrorConnectingEvent, handler
         Try
-            Dim ex As ApplicationException = Assert.Throws(Of ApplicationException)(Sub() QBUtil.OpenConnectionBeginSession(2, 1))
+            Dim ex As ApplicationException = Assert.Throws(Of ApplicationException)(Sub() QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser))
             Assert.Contains("not set", ex.Message)
             Assert.Equal(QBUtil.QBConnectionStatusEnum.ENDED, QBUtil.QBConnectionStatus)
             Assert.False(QBUtil.SessionBegun)
-            QBUtil.OpenConnectionBeginSession(2, 1)
+            QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
         Finally
             RemoveHandler QBUtil.QBErrorConnectingEvent, handler
         End Try

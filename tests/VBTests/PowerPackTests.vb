@@ -29,7 +29,7 @@ Public Class PowerPackTests
     ''' </summary>
     Private Shared Function Load(Optional ByVal versions As String = "1.0 3.0 2.1 2.0") As String
         Dim file As String = TestCompany.Open(versions)
-        QBUtil.OpenConnectionBeginSession(2, 1)
+        QBUtil.OpenConnectionBeginSession(QBFC4Lib.ENConnectionType.ctLocalQBDLaunchUI, QBFC4Lib.ENOpenMode.omMultiUser)
         Globals.GetField("QBVersionSupported").SetValue(Nothing, QBUtil.VersionSupported())
         QBUtil.EndSessionCloseConnection()
         Globals.GetMethod("RefreshLists").Invoke(Nothing, Nothing)
